@@ -11,19 +11,14 @@ Partial Public Class fenlaLio
     'the message to the connection which has entered too many wrong passwords.
     'the message to indicate the connected user does not have the permission to run alarm.
     'the message prefix of every reply
-    Protected Const strcstReplyPrefix As String = "Reply|"
 #End Region
 
 
 #Region "Constants for bell system & iBell Plus Lib"
     'The message if the username or password of the new connection is empty
-    Protected Const strcstInfoEmptyUsernameOrPassword As String = "Info|Empty username or password is invalid.|0$"
     'The message when an unauthorised user wants to run alarm via the server
-    Protected Const strcstInfoUnauthorisedConnection As String = "Info|Unauthorised connection.|0$"
     'The message when connection becomes time out
-    Protected Const strcstInfoSessionEnded As String = "Info|Session ended.|0$"
     'The message to the connection which has entered too many wrong passwords.
-    Protected Const strcstExceedLoginLimit As String = "Info|Login limit exceeded.|ALARM_SERVER_KEY_PLACEHOLDER$"
 #End Region
 
 #End Region

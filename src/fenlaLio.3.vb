@@ -7,7 +7,6 @@ Partial Public Class fenlaLio
 
     Private str_drameLioRoot As String
 
-    Public Const DBT_CONFIGCHANGECANCELED As Integer = &H19
 
     Friend WithEvents drameLioControllerIcon As System.Windows.Forms.NotifyIcon
 
@@ -111,7 +110,7 @@ Partial Public Class fenlaLio
         Static blnPreRingtonAudioIsAccessible As Boolean = False
 
         Try
-            Dim strRingtonFileLocationAndName As String = str_drameLioRoot & "\Audio Files\BellRingtone"
+            Dim strRingtonFileLocationAndName As String = str_iBellRoot & "\Audio Files\BellRingtone"
 
             ' .mp3 is tried before .wav, the same order PlayBellRington uses.
             If File.Exists(strRingtonFileLocationAndName & ".mp3") Then
@@ -153,7 +152,7 @@ Partial Public Class fenlaLio
         blnAlarmAudioIsAccessible = False
 
         Try
-            Dim strAudioFileFolderLocation As String = str_drameLioRoot & "\Audio Files"
+            Dim strAudioFileFolderLocation As String = str_iBellRoot & "\Audio Files"
 
             ' Verify the Audio Files folder exists
             If Not Directory.Exists(strAudioFileFolderLocation) Then
@@ -199,7 +198,7 @@ Partial Public Class fenlaLio
         Dim blnIsRingtonePlaying As Boolean = False
 
         Try
-            Dim strRingtonName As String = str_drameLioRoot & "\Audio Files\BellRingtone"
+            Dim strRingtonName As String = str_iBellRoot & "\Audio Files\BellRingtone"
 
             Dim strBellRingtoneName As Object
             strBellRingtoneName = strRingtonName & ".mp3"
@@ -208,7 +207,7 @@ Partial Public Class fenlaLio
                 strBellRingtoneName = strRingtonName & ".wav"
 
                 If Not File.Exists(strBellRingtoneName) Then
-                    Dim strBellRingtoneNotFoundMsg As String = "* Error: The rington file BellRingtone is not found in the folder: " & str_drameLioRoot & "\Audio Files"
+                    Dim strBellRingtoneNotFoundMsg As String = "* Error: The rington file BellRingtone is not found in the folder: " & str_iBellRoot & "\Audio Files"
                     Dim strBellRingtoneInoperationalMsg As String = "* Warning: The bell rington is not operational."
 
                     logControllerMessageAndAddToStatusBox(strBellRingtoneNotFoundMsg)
@@ -250,10 +249,10 @@ Partial Public Class fenlaLio
 
             ' AudioFileName is joined to the Audio Files folder as given, so it must already carry
             ' its extension, unlike the ringtone and alarm base names.
-            Dim strAlarmAudioFileLocation As String = str_drameLioRoot & "\Audio Files\" & strAlarmAudio
+            Dim strAlarmAudioFileLocation As String = str_iBellRoot & "\Audio Files\" & strAlarmAudio
 
             If Not File.Exists(strAlarmAudioFileLocation) Then
-                Dim strAlarmAudioNotFoundMsg As String = "* Error: The alarm audio file " & strAlarmAudio & " is not found in the folder: " & str_drameLioRoot & "\Audio Files"
+                Dim strAlarmAudioNotFoundMsg As String = "* Error: The alarm audio file " & strAlarmAudio & " is not found in the folder: " & str_iBellRoot & "\Audio Files"
                 Dim strAudioAlarmInoperationalMsg As String = "* Warning: The alarm " & objAlarmAudio.Name & " is not operational."
                 logControllerMessageAndAddToStatusBox(strAlarmAudioNotFoundMsg)
                 logControllerMessageAndAddToStatusBox(strAudioAlarmInoperationalMsg)
@@ -357,13 +356,13 @@ Partial Public Class fenlaLio
                 e.Cancel = True
                 Me.Show()
                 Me.WindowState = FormWindowState.Normal
-                drameLioControllerIcon.Visible = True
+                iBellControllerIcon.Visible = True
             Else
                 bgwWorkerOnServer.CancelAsync()
                 bgwWorkerOnServer.Dispose()
 
                 ' Disposed so the tray icon does not linger after the process exits.
-                drameLioControllerIcon.Dispose()
+                iBellControllerIcon.Dispose()
 
                 objLog.TraceLog("------ End of drameLio Scheduler Plus Session ------", "Controller Plus Log")
             End If
@@ -453,16 +452,16 @@ Partial Public Class fenlaLio
     Private Sub ShowStatusInBalloontip(ByVal blnWarming As Boolean, ByVal strMessage As String)
         Try
             If blnWarming = True Then
-                drameLioControllerIcon.BalloonTipIcon = ToolTipIcon.Warning
-                drameLioControllerIcon.BalloonTipTitle = "drameLio Controller Plus Warning"
-                drameLioControllerIcon.BalloonTipText = strMessage
+                iBellControllerIcon.BalloonTipIcon = ToolTipIcon.Warning
+                iBellControllerIcon.BalloonTipTitle = "drameLio Controller Plus Warning"
+                iBellControllerIcon.BalloonTipText = strMessage
                 ' The timeout is in milliseconds: 9 seconds for warnings and 4 seconds for info.
-                drameLioControllerIcon.ShowBalloonTip(9000)
+                iBellControllerIcon.ShowBalloonTip(9000)
             Else
-                drameLioControllerIcon.BalloonTipIcon = ToolTipIcon.Info
-                drameLioControllerIcon.BalloonTipTitle = "drameLio Controller Plus Info"
-                drameLioControllerIcon.BalloonTipText = strMessage
-                drameLioControllerIcon.ShowBalloonTip(4000)
+                iBellControllerIcon.BalloonTipIcon = ToolTipIcon.Info
+                iBellControllerIcon.BalloonTipTitle = "drameLio Controller Plus Info"
+                iBellControllerIcon.BalloonTipText = strMessage
+                iBellControllerIcon.ShowBalloonTip(4000)
             End If
         Catch ex As Exception
             objLog.TraceLog("ShowBalloontip() Exception: " & ex.Message, "Controller Plus Log")
@@ -478,7 +477,7 @@ Partial Public Class fenlaLio
         Static blnFirstTime As Boolean = True
 
         Try
-            drameLioControllerIcon.Visible = True
+            iBellControllerIcon.Visible = True
 
             If blnRelayPluggedIn Then
                 If Not blnRelayIsConnected Then
@@ -504,39 +503,39 @@ Partial Public Class fenlaLio
             Static blnFirstDisplay As Boolean = True
 
             If blnRelayPluggedIn And blnDatabaseIsAccessible Then
-                drameLioControllerIcon.BalloonTipIcon = ToolTipIcon.Info
+                iBellControllerIcon.BalloonTipIcon = ToolTipIcon.Info
 
                 If blnBellTimetableIsPaused Then
-                    drameLioControllerIcon.BalloonTipTitle = "drameLio Notification:"
-                    drameLioControllerIcon.BalloonTipText = "* Bell Timetable is paused." & vbCrLf & "* drameLio Controller Plus is stand-by."
+                    iBellControllerIcon.BalloonTipTitle = "drameLio Notification:"
+                    iBellControllerIcon.BalloonTipText = "* Bell Timetable is paused." & vbCrLf & "* drameLio Controller Plus is stand-by."
                 Else
-                    drameLioControllerIcon.BalloonTipTitle = "drameLio Controller Plus Info"
-                    drameLioControllerIcon.BalloonTipText = "drameLio Controller Plus is operational."
+                    iBellControllerIcon.BalloonTipTitle = "drameLio Controller Plus Info"
+                    iBellControllerIcon.BalloonTipText = "drameLio Controller Plus is operational."
                 End If
 
                 ' While the system stays healthy, the info tip is shown only on the first healthy
                 ' call or after a status change.
                 If blnStatusChanged Or blnStatusChanged Or blnFirstDisplay Then
                     blnFirstDisplay = False
-                    drameLioControllerIcon.ShowBalloonTip(10000)
+                    iBellControllerIcon.ShowBalloonTip(10000)
                 End If
             Else
-                drameLioControllerIcon.BalloonTipIcon = ToolTipIcon.Warning
-                drameLioControllerIcon.BalloonTipTitle = "drameLio Controller Plus Alarm"
+                iBellControllerIcon.BalloonTipIcon = ToolTipIcon.Warning
+                iBellControllerIcon.BalloonTipTitle = "drameLio Controller Plus Alarm"
 
                 If blnRelayPluggedIn Then
-                    drameLioControllerIcon.BalloonTipText = "No access to Database." & vbCrLf & "drameLio Controller Plus is standby."
+                    iBellControllerIcon.BalloonTipText = "No access to Database." & vbCrLf & "drameLio Controller Plus is standby."
                 Else
                     If blnDatabaseIsAccessible Then
-                        drameLioControllerIcon.BalloonTipText = "* USB relay is not connected."
+                        iBellControllerIcon.BalloonTipText = "* USB relay is not connected."
                     Else
-                        drameLioControllerIcon.BalloonTipText = "* USB relay & Database are both inaccessible." & vbCrLf & "drameLio Controller Plus is standby."
+                        iBellControllerIcon.BalloonTipText = "* USB relay & Database are both inaccessible." & vbCrLf & "drameLio Controller Plus is standby."
                     End If
                 End If
 
                 ' The warning tip is shown on every call while the relay or the database is down,
                 ' changed or not.
-                drameLioControllerIcon.ShowBalloonTip(9000)
+                iBellControllerIcon.ShowBalloonTip(9000)
             End If
 
             ' On the first call the status is always displayed and logged, even without a change.

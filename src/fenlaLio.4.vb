@@ -13,14 +13,6 @@ Partial Public Class fenlaLio
 
     'Cross event variables
 
-    ''' <summary>
-    ''' Windows message and wParam values compared in WndProc.
-    ''' </summary>
-    Public Const WM_DEVICECHANGE As Integer = &H219 '537
-    Public Const DBT_DEVICEARRIVAL As Integer = &H8000 '32768
-    Public Const DBT_DEVICEREMOVECOMPLETE As Integer = &H8004 '32772
-
-
     Private Sub DisplayAndLogStatus()
         'This sub display and log current device status accordingly based on the bell device and its hardware connection
         'The "Play"/"Stop" bell button is also enabled/disabled based on device status.

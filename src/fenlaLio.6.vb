@@ -689,13 +689,13 @@ Partial Public Class fenlaLio
 
                 ' Relay plus audio: the relay is switched off here as well as the audio.
                 If intBellDeviceType = 3 Then
-                    Dim noError As Boolean = TurnOffBellDevice()  'Turn off the bell relay.
+                    TurnOffBellDevice()  'Turn off the bell relay.
                     Exit Sub
                 End If
 
             Else
                 'Stop all ringing.
-                Dim noError As Boolean = TurnOffBellDevice()
+                TurnOffBellDevice()
 
             End If
 

@@ -102,7 +102,7 @@ Partial Public Class fenlaLio
             Return
          End If
 
-         pctrboxIndictorRGY.Image = Image.FromFile(strTrafficLightImageFolderPath & "\" & strImageName)
+         pctrboxIndictorRGY.Image = Image.FromStream(New System.IO.MemoryStream(System.IO.File.ReadAllBytes(strTrafficLightImageFolderPath & "\" & strImageName)))
 
       Catch ex As Exception
          logControllerMessageAndAddToStatusBox(" ChangeTrafficLightImage() Exception: " & ex.Message)

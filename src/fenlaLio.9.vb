@@ -28,11 +28,6 @@ Partial Public Class fenlaLio
     'the following two lines of code are mandatory for server socket connection.
     'information strings sent to client
     ' login info and authentication is handled in codes from module: iBell_Plus_Login.vb
-    Protected Const strcstInfoUnauthorisedConnection = "Info|Unauthorised connection.|0$"
-    Protected Const strcstConnectionTimeout = "Info|Session timeout.|0$"
-    Protected Const strcstInfoSessionEnded = "Info|Session ended.|0$"
-    Protected Const strcstInfoServerStopped = "Info|Alarm server was stopped.|0$"
-    Protected Const strcstInvalidRequest = "Info|Invalid request|iBell@l@rmServer2o14$"
 
 
     ' 2. server objects and variables
