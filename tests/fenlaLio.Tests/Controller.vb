@@ -1,6 +1,7 @@
 Imports System.Reflection
 Imports System.Threading
 Imports fenlaLio
+Imports Mono.Data.Sqlite
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -25,7 +26,23 @@ Public Class Controller
     Private WithEvents Answerer As New System.Windows.Forms.Timer With {.Interval = 50}
     Private LastLogin As Form, SeenAtLastLogin As Integer
 
-    Public Sub New()
+    Private ReadOnly blnFromStart As Boolean
+
+    ''' <summary>
+    ''' Behind the licence check by default; with blnFromStart the window is shown with its own Load
+    ''' handler, in the program's start-up folder, as the program starts.
+    ''' </summary>
+    Public Sub New(Optional ByVal blnFromStart As Boolean = False)
+        Me.blnFromStart = blnFromStart
+        Console.SetOut(Output)
+        Answerer.Start()
+        Form = New Global.fenlaLio.fenlaLio()
+        If blnFromStart Then
+            Root = Application.StartupPath
+            Form.Show()
+            Return
+        End If
+
         Root = Path.Combine(Path.GetTempPath(), "ibell-" & Guid.NewGuid().ToString("N"))
         Dim strBin As String = AppDomain.CurrentDomain.BaseDirectory
         For Each strFolder In {"Audio Files", "Image Files"}
@@ -34,11 +51,7 @@ Public Class Controller
                 File.Copy(strFile, Path.Combine(Root, strFolder, Path.GetFileName(strFile)))
             Next
         Next
-        Console.SetOut(Output)
-        Answerer.Start()
-
-        Form = New Global.fenlaLio.fenlaLio()
-        GetType(Form).GetEvent("Load").RemoveEventHandler(Form, [Delegate].CreateDelegate(GetType(EventHandler), Form, "fenlaLioPlus_Load"))
+        GetType(Global.fenlaLio.fenlaLio).GetEvent("Load").RemoveEventHandler(Form, [Delegate].CreateDelegate(GetType(EventHandler), Form, "fenlaLioPlus_Load"))
         ' What the Load handler sets before the licence check.
         [Set]("str_iBellRoot", Root)
         [Set]("strTrafficLightImageFolderPath", Root & "\Image Files")
@@ -47,6 +60,105 @@ Public Class Controller
         [Set]("objSystemInfo", New clsSystemInfo(Root))
         Form.Show()
         Pump(100)
+    End Sub
+
+    ''' <summary>
+    ''' Makes Database\iBellPlusDB.accdb under the folder from the shipped schema, then runs the
+    ''' test's own statements on it, each with its values as parameters ?1, ?2, ...
+    ''' </summary>
+    Public Shared Sub MakeDatabase(ByVal strFolder As String, ParamArray statements()() As Object)
+        Directory.CreateDirectory(Path.Combine(strFolder, "Database"))
+        Dim strFile As String = Path.Combine(strFolder, "Database", "iBellPlusDB.accdb")
+        File.Delete(strFile)
+        Sql(strFile, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Database", "iBellPlusDB.sql")))
+        For Each statement In statements
+            Sql(strFile, CStr(statement(0)), statement.Skip(1).ToArray())
+        Next
+    End Sub
+
+    Public Shared Function Sql(ByVal strFile As String, ByVal strSql As String, ParamArray values() As Object) As Object
+        Using connection As New SqliteConnection("Data Source=" & strFile)
+            connection.Open()
+            Dim command As SqliteCommand = connection.CreateCommand()
+            command.CommandText = strSql
+            For i As Integer = 0 To values.Length - 1
+                command.Parameters.Add(New SqliteParameter(CStr(i + 1), values(i)))
+            Next
+            Return command.ExecuteScalar()
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Runs a statement on this controller's database.
+    ''' </summary>
+    Public Function Sql(ByVal strSql As String, ParamArray values() As Object) As Object
+        Return Sql(Path.Combine(Root, "Database", "iBellPlusDB.accdb"), strSql, values)
+    End Function
+
+    ''' <summary>
+    ''' The Load handler's steps from the database check on, with the licence check, which the
+    ''' stand-in refuses, left out: what the program runs once ValidateLicenseAndActivation passes.
+    ''' </summary>
+    Public Sub Start()
+        Dim objSystemInfo As Object = [Get]("objSystemInfo")
+        Assert.True(objSystemInfo.CheckDatabase() AndAlso objSystemInfo.RetrieveSystemData())
+        [Set]("blnDatabaseIsAccessible", True)
+        ' ValidateLicenseAndActivation stands here.
+        Dim objData As Object = objSystemInfo.SystemData
+        If objData.VerifyingUser AndAlso Not CBool([Call]("VerifyUser")) Then
+            [Set]("blnControllerIsClosing", True)
+            Form.Close()
+            Return
+        End If
+        CType([Get]("spRelaySerialPort"), System.IO.Ports.SerialPort).PortName = objData.RelayPort
+        [Set]("strDbConnectionString", objSystemInfo.DbConnectionString)
+        [Set]("objBellSettings", New DayBellSettings)
+        [Set]("dtMidnightOperationDate", Today.AddDays(-1))
+        [Set]("blnTomorrowSettingsIsLoaded", False)
+        [Set]("strMidnightAutoLoadingTime", " 11:59:50 PM")
+        [Call]("SetupIntervalForMidnightOperationTimer")
+        Ctl(Of Control)("AxWindowsMediaPlayer").Visible = False
+
+        Dim strDevices() As String = {"Electric Bell", "Audio Speaker", "Bell & Speaker"}
+        For Each strKind In {"Bell", "Alarm"}
+            Dim intType As Integer = If(strKind = "Bell", objData.BellDeviceType, objData.AlarmDeviceType)
+            [Set]("int" & strKind & "DeviceType", intType)
+            If intType < 1 OrElse intType > 3 Then
+                [Call]("logControllerMessageAndAddToStatusBox", "Unknown " & strKind.ToLower() & " device type " & intType & vbNewLine &
+                       "Please ask your system administrator to check the database.")
+                [Set]("blnControllerIsClosing", True)
+                Form.Close()
+                Return
+            End If
+            Ctl(Of TextBox)("txtbox" & strKind & "Device").Text = strDevices(intType - 1)
+        Next
+        [Set]("blnIsMobileAlarmSet", objData.SetMobileAlarm)
+
+        If objData.BellDeviceType <> 2 Then
+            If Not CBool([Call]("CheckRelayConnection")) Then
+                CType([Get]("objLog"), clsMessageLog).ModelessDisplayAndLog("USB Serial Port (" & objData.RelayPort & ") for the USB relay was not found. " & vbNewLine &
+                    "Please make sure the USB relay is plugged in.", "Controller Plus Log")
+            End If
+            StartTimer("RelayCheckingTimer", 2000)
+        End If
+        StartTimer("DatabaseCheckingTimer", 5000)
+        [Call]("ConfigureAlarmAndDrill")
+        If Now < CDate(Today & " 11:59:01 PM") Then
+            [Call]("logControllerMessageAndAddToStatusBox", "Loading today's bell timetable.")
+            [Call]("SetupBellTimetableAndTimer", Today)
+        End If
+        StartTimer("CheckUpdateTimer", 50000)
+        Ctl(Of TextBox)("txtboxDate").Text = Today.ToString("D")
+        StartTimer("DigitalTimer", 1000)
+        [Set]("blnIsMobileAlarmServerStarted", False)
+        [Set]("blnIsMobileAlarmControlSet", False)
+        [Call]("ProcessMobileAlarmSetting", objData.SetMobileAlarm)
+    End Sub
+
+    Private Sub StartTimer(ByVal strName As String, ByVal intInterval As Integer)
+        Dim tmr As System.Windows.Forms.Timer = CType([Get](strName), System.Windows.Forms.Timer)
+        tmr.Interval = intInterval
+        tmr.Start()
     End Sub
 
     Public Function [Get](ByVal strName As String) As Object
@@ -97,7 +209,7 @@ Public Class Controller
             Seen.Add(CStr(f.GetType().GetField("msgbox_text", AllMembers).GetValue(f)))
             Dim buttons = CType(f.GetType().GetField("buttons", AllMembers).GetValue(f), Button()).Where(Function(b) b IsNot Nothing).ToList()
             Dim strWant As String = If(Replies.Count > 0 AndAlso buttons.Any(Function(b) b.Text.Replace("&", "") = Replies.Peek()), Replies.Dequeue(), If(buttons.Any(Function(b) b.Text = "OK"), "OK", "No"))
-            buttons.First(Function(b) b.Text.Replace("&", "") = strWant).PerformClick()
+            Click(buttons.First(Function(b) b.Text.Replace("&", "") = strWant))
         ElseIf TypeOf f Is fclsLoginControllerPlus AndAlso (f IsNot LastLogin OrElse Seen.Count > SeenAtLastLogin) Then
             LastLogin = f
             SeenAtLastLogin = Seen.Count
@@ -106,11 +218,19 @@ Public Class Controller
             If strReply.Contains("/") Then
                 controls("txtboxUsername").Text = strReply.Split("/"c)(0)
                 controls("txtboxPassword").Text = strReply.Split("/"c)(1)
-                CType(controls("btnLogin"), Button).PerformClick()
+                Click(controls("btnLogin"))
             Else
-                CType(controls("btnCancel"), Button).PerformClick()
+                Click(controls("btnCancel"))
             End If
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Clicks once this tick is over: a click that opens another dialog must not run inside the
+    ''' tick, or the timer cannot tick again to answer it.
+    ''' </summary>
+    Private Shared Sub Click(ByVal btn As Control)
+        btn.BeginInvoke(New MethodInvoker(AddressOf CType(btn, Button).PerformClick))
     End Sub
 
     ''' <summary>
@@ -138,18 +258,17 @@ Public Class Controller
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        [Set]("blnControllerIsClosing", True)
-        [Call]("StopAllTimersAndAudioPlayersForCloseController")
         Answerer.Stop()
         If Not Form.IsDisposed Then
+            [Set]("blnControllerIsClosing", True)
+            [Call]("StopAllTimersAndAudioPlayersForCloseController")
             CType([Get]("iBellControllerIcon"), NotifyIcon).Dispose()
             Form.Close()
             Form.Dispose()
         End If
         Console.SetOut(New StreamWriter(Console.OpenStandardOutput()) With {.AutoFlush = True})
-        Try
-            Directory.Delete(Root, True)
-        Catch ex As IOException
-        End Try
+        For Each strFolder In If(blnFromStart, {Path.Combine(Root, "Database"), Path.Combine(Root, "Log Files")}, {Root})
+            If Directory.Exists(strFolder) Then Directory.Delete(strFolder, True)
+        Next
     End Sub
 End Class
