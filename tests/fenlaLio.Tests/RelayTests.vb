@@ -1,0 +1,83 @@
+Imports System.Drawing
+
+''' <summary>
+''' The electric bell on the USB relay's stand-in.
+''' </summary>
+Public Class RelayTests
+
+    Private Shared Function Started(ByVal strPort As String, ByVal intBellDevice As Integer, ParamArray statements()() As Object) As Controller
+        Dim c As New Controller()
+        Dim system() As Object = {"UPDATE SystemInfo SET Bell_Device_Type = ?1, Alarm_Device_Type = 1, Relay_Port = ?2", intBellDevice, strPort}
+        Controller.MakeDatabase(c.Root, statements.Prepend(system).ToArray())
+        c.Start()
+        Return c
+    End Function
+
+    Private Shared Function Light(ByVal c As Controller) As Color
+        Return CType(c.Ctl(Of PictureBox)("pctrboxIndictorRGY").Image, Bitmap).GetPixel(5, 5)
+    End Function
+
+    <Fact>
+    Public Sub RingAndStopBellSwitchTheRelayAndOnBellAndSpeakerTheRingtoneToo()
+        Using relay As New Relay("/dev/ttyUSB91"), c As Controller = Started(relay.Port, 1)
+            Dim btn As Button = c.Ctl(Of Button)("btnRingOrStopBell")
+            btn.PerformClick()
+            btn.PerformClick()
+            Assert.True(Controller.PumpUntil(Function() relay.Commands().Count >= 3))
+            Assert.Equal({"relay on", "relay off"}, relay.Commands().Skip(1))
+
+            c.Set("intBellDeviceType", 3)
+            btn.PerformClick()
+            Assert.Contains("Media player: playing " & c.Root & "\Audio Files\BellRingtone.wav", c.Output.ToString())
+            btn.PerformClick()
+            Assert.Contains("Media player: stopped " & c.Root & "\Audio Files\BellRingtone.wav", c.Output.ToString())
+            Assert.True(Controller.PumpUntil(Function() relay.Commands().Count >= 5))
+            Assert.Equal({"relay on", "relay off", "relay on", "relay off"}, relay.Commands().Skip(1))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AScheduledBellRingsTheRelayAtItsTimeForItsDuration()
+        Dim dtBell As Date = Now.AddSeconds(3)
+        Dim strBells As String = "Period 1@" & dtBell.ToString("HH:mm:ss") & "^2|Period 2@" & dtBell.AddHours(1).ToString("HH:mm:ss") & "^5|"
+        Using relay As New Relay("/dev/ttyUSB92"), c As Controller = Started(relay.Port, 1,
+                {"INSERT INTO " & If(Today.Year Mod 2 = 0, "SpecificDayEven", "SpecificDayOdd") & " (Day_No, Bell_Settings) VALUES (?1, ?2)", Today.DayOfYear, strBells})
+            Assert.True(Controller.PumpUntil(Function() relay.Commands().Contains("relay on")))
+            Dim dtRang As Date = Now
+            Assert.InRange(dtRang, dtBell.AddSeconds(-1), dtBell.AddSeconds(2))
+            Assert.True(Controller.PumpUntil(Function() relay.Commands().Contains("relay off")))
+            Assert.InRange(Now.Subtract(dtRang).TotalSeconds, 1.5, 3.5)
+            Assert.Contains("Next bell time: " & dtBell.AddHours(1).ToString("HH:mm:ss"), c.Status())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UnpluggingAndPluggingTheRelayIsReportedAndShown()
+        Using relay As New Relay("/dev/ttyUSB93", blnPlugIn:=False),
+              c As Controller = Started(relay.Port, 1, {"INSERT INTO Alarm (Alarm_Name, IsBell_Alarm, Alarm_Pattern) VALUES ('Fire', 1, '3+1|#2')"})
+            Dim btn As Button = c.Ctl(Of Button)("btnRingOrStopBell")
+            Assert.Contains("* USB relay is Not connnected.", c.Status())
+            Assert.Equal("Bell Alarm Fault", c.Ctl(Of Label)("lblAlarmWarning").Text)
+            Assert.False(btn.Enabled)
+            Assert.Equal(Color.FromArgb(255, 0, 0), Light(c))
+
+            ' Plugged in: Windows tells the window of the device's arrival.
+            relay.PlugIn()
+            Dim m As Message = Message.Create(c.Form.Handle, &H219, New IntPtr(&H8000), IntPtr.Zero)
+            c.Call("WndProc", m)
+            Assert.Contains("USB relay is connnected.", c.Status())
+            Assert.Equal("", c.Ctl(Of Label)("lblAlarmWarning").Text)
+            Assert.True(btn.Enabled)
+            Assert.Equal(Color.FromArgb(0, 160, 0), Light(c))
+
+            ' Unplugged: the relay check finds it gone.
+            relay.Unplug()
+            Dim tmrRelay As System.Windows.Forms.Timer = CType(c.Get("RelayCheckingTimer"), System.Windows.Forms.Timer)
+            tmrRelay.Interval = 100
+            Assert.True(Controller.PumpUntil(Function() Not btn.Enabled))
+            Assert.EndsWith("* USB relay is Not connnected." & vbLf & "---------------------------------------------------------------------------------", c.Status())
+            Assert.Equal(Color.FromArgb(255, 0, 0), Light(c))
+            Assert.Equal(10000, tmrRelay.Interval)
+        End Using
+    End Sub
+End Class
