@@ -590,9 +590,9 @@ Partial Public Class fenlaLio
                 If objDayDrillSettings.DrillNum > 0 AndAlso objDayDrillSettings.AllDone = False Then
                     Dim lst As List(Of DrillTypeNameTime) = objDayDrillSettings.GetDrillList
                     For Each dn As DrillTypeNameTime In lst
-                        ' Exact DateTime equality, so a drill only blocks a bell set to the same
-                        ' second.
-                        If dtBellTime = dn.Time Then Return True
+                        ' Drill times hold only the time of day, so the bell's time of day is compared,
+                        ' and a drill only blocks a bell set to the same second.
+                        If dtBellTime.TimeOfDay = dn.Time.TimeOfDay Then Return True
                     Next
                 End If
             End If

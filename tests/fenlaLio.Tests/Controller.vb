@@ -19,6 +19,8 @@ Public Class Controller
     Public ReadOnly Root As String
     ''' <summary>Texts of the message boxes shown, in order.</summary>
     Public ReadOnly Seen As New List(Of String)
+    ''' <summary>How many times a login dialog was answered.</summary>
+    Public Logins As Integer
     ''' <summary>What the media-player stand-in wrote.</summary>
     Public ReadOnly Output As New StringWriter
     Private ReadOnly Replies As New Queue(Of String)
@@ -63,6 +65,16 @@ Public Class Controller
     End Sub
 
     ''' <summary>
+    ''' A controller started behind the licence check on a database with the given rows.
+    ''' </summary>
+    Public Shared Function Started(ParamArray statements()() As Object) As Controller
+        Dim c As New Controller()
+        MakeDatabase(c.Root, statements)
+        c.Start()
+        Return c
+    End Function
+
+    ''' <summary>
     ''' Makes Database\iBellPlusDB.accdb under the folder from the shipped schema, then runs the
     ''' test's own statements on it, each with its values as parameters ?1, ?2, ...
     ''' </summary>
@@ -70,13 +82,40 @@ Public Class Controller
         Directory.CreateDirectory(Path.Combine(strFolder, "Database"))
         Dim strFile As String = Path.Combine(strFolder, "Database", "iBellPlusDB.accdb")
         File.Delete(strFile)
-        Sql(strFile, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Database", "iBellPlusDB.sql")))
+        RunSql(strFile, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Database", "iBellPlusDB.sql")))
         For Each statement In statements
-            Sql(strFile, CStr(statement(0)), statement.Skip(1).ToArray())
+            RunSql(strFile, CStr(statement(0)), statement.Skip(1).ToArray())
         Next
     End Sub
 
-    Public Shared Function Sql(ByVal strFile As String, ByVal strSql As String, ParamArray values() As Object) As Object
+    ''' <summary>Rows of the Alarm table: bell and audio patterns of each alarm.</summary>
+    Public Shared ReadOnly Alarms() As Object = {"INSERT INTO Alarm (Alarm_Name, IsBell_Alarm, Alarm_Pattern) VALUES " &
+        "('Fire', 1, '1+1|#2'), ('Lockdown', 1, '1+1|#2'), ('All Clear', 1, '1+0|#1'), ('Earthquake', 1, '1+1|#1'), " &
+        "('Fire', 0, 'Fire-Alarm.wav|#2'), ('Lockdown', 0, 'Lockdown-Alarm.wav|#1'), ('All Clear', 0, 'BellRingtone.wav|#1'), ('Evacuate', 0, 'Fire-Alarm.wav|#1')"}
+    ''' <summary>Rows of the UserAccount table: a teacher and the administrator.</summary>
+    Public Shared ReadOnly Users() As Object = {"INSERT INTO UserAccount (User_Name, Pass_word, User_Type) VALUES ('Teacher', 'chalk', 2), ('Administrator', 'key', 3)"}
+
+    ''' <summary>The SystemInfo row's devices and relay port.</summary>
+    Public Shared Function Devices(ByVal intBell As Integer, ByVal intAlarm As Integer, Optional ByVal strPort As String = "/dev/ttyUSB99") As Object()
+        Return {"UPDATE SystemInfo SET Bell_Device_Type = ?1, Alarm_Device_Type = ?2, Relay_Port = ?3", intBell, intAlarm, strPort}
+    End Function
+
+    ''' <summary>Today's row of the year's timetable, with bells as "name@HH:mm:ss^seconds|...".</summary>
+    Public Shared Function Bells(ByVal strBells As String) As Object()
+        Return {"INSERT INTO " & If(Today.Year Mod 2 = 0, "SpecificDayEven", "SpecificDayOdd") & " (Day_No, Bell_Settings) VALUES (?1, ?2)", Today.DayOfYear, strBells}
+    End Function
+
+    ''' <summary>Today's drill row, with drills as "n^Alarm@HH:mm:ss~All Clear@HH:mm:ss|...".</summary>
+    Public Shared Function Drills(ByVal blnBell As Boolean, ByVal strDrills As String) As Object()
+        Return {"INSERT INTO AlarmDrills (Drill_Date, IsBell_Alarm, Drill_Settings) VALUES (?1, ?2, ?3)", Today, blnBell, "Drills|" & strDrills & "|"}
+    End Function
+
+    ''' <summary>A time of day some seconds from now, as the timetables write it.</summary>
+    Public Shared Function At(ByVal intSeconds As Integer) As String
+        Return Now.AddSeconds(intSeconds).ToString("HH:mm:ss")
+    End Function
+
+    Public Shared Function RunSql(ByVal strFile As String, ByVal strSql As String, ParamArray values() As Object) As Object
         Using connection As New SqliteConnection("Data Source=" & strFile)
             connection.Open()
             Dim command As SqliteCommand = connection.CreateCommand()
@@ -92,7 +131,7 @@ Public Class Controller
     ''' Runs a statement on this controller's database.
     ''' </summary>
     Public Function Sql(ByVal strSql As String, ParamArray values() As Object) As Object
-        Return Sql(Path.Combine(Root, "Database", "iBellPlusDB.accdb"), strSql, values)
+        Return RunSql(Path.Combine(Root, "Database", "iBellPlusDB.accdb"), strSql, values)
     End Function
 
     ''' <summary>
@@ -187,6 +226,10 @@ Public Class Controller
         Return String.Join(vbLf, Ctl(Of ListBox)("lstboxStatus").Items.Cast(Of Object))
     End Function
 
+    Public Function LastStatus() As String
+        Return Ctl(Of ListBox)("lstboxStatus").Items.Cast(Of String).Last(Function(s) Not s.StartsWith("-----"))
+    End Function
+
     Public Function Log(Optional ByVal strLog As String = "Controller Plus Log") As String
         Dim strFolder As String = Path.Combine(Root, "Log Files", strLog)
         Return String.Join(vbLf, Directory.GetFiles(strFolder).Select(Function(f) File.ReadAllText(f)))
@@ -212,6 +255,7 @@ Public Class Controller
             Click(buttons.First(Function(b) b.Text.Replace("&", "") = strWant))
         ElseIf TypeOf f Is fclsLoginControllerPlus AndAlso (f IsNot LastLogin OrElse Seen.Count > SeenAtLastLogin) Then
             LastLogin = f
+            Logins += 1
             SeenAtLastLogin = Seen.Count
             Dim strReply As String = If(Replies.Count > 0, Replies.Dequeue(), "Cancel")
             Dim controls = f.Controls.Cast(Of Control).ToDictionary(Function(c) c.Name)

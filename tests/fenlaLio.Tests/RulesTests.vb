@@ -1,0 +1,65 @@
+''' <summary>
+''' The rules the alarms, drills and bells rest on: bell patterns, drill strings and the intervals to
+''' the next bell and drill.
+''' </summary>
+Public Class RulesTests
+
+    <Fact>
+    Public Sub ABellPatternStepsThroughItsPairsAndCountsItsLoops()
+        Dim objPattern As New AlarmBellSettings("Fire", "2+1|5+3|#2")
+        Assert.Equal(2, objPattern.RingPausePairNum)
+        Assert.Equal(2, objPattern.LoopNumLeft)
+        Assert.Null(objPattern.CurrentBellItem)
+        Assert.Equal(2000, objPattern.NextBellItem.RingDurationMilliSec)
+        Assert.Equal(1000, objPattern.CurrentBellItem.PauseDurationMilliSec)
+        Assert.Equal(5000, objPattern.NextBellItem.RingDurationMilliSec)
+        Assert.Equal(3000, objPattern.CurrentBellItem.PauseDurationMilliSec)
+        Assert.Null(objPattern.NextBellItem)
+        objPattern.ResetAlarmItemIndex()
+        Assert.Equal(1, objPattern.LoopNumLeft)
+        Assert.Equal(2000, objPattern.NextBellItem.RingDurationMilliSec)
+        objPattern.ResetAlarmItemIndex()
+        objPattern.ResetAlarmItemIndex()
+        Assert.Equal(-1, objPattern.LoopNumLeft)
+    End Sub
+
+    <Fact>
+    Public Sub ADrillStringGivesEachDrillAndItsAllClearInTurn()
+        Dim objDrills As New DayDrillSettings(True, "Day|1^Fire@08:00:00~All Clear@08:05:00|2^Lockdown@10:00:00~All Clear (no signal)@10:02:00|")
+        Assert.Equal(4, objDrills.DrillNum)
+        Assert.Equal(-1, objDrills.IsBellMode)
+        Dim items = objDrills.GetDrillList.Select(Function(d) d.Name & "@" & d.Time.ToString("HH:mm") & "=" & d.IsAlarm)
+        Assert.Equal({"Fire@08:00=True", "All Clear@08:05=False", "Lockdown@10:00=True", "All Clear (no signal)@10:02=False"}, items)
+        For i As Integer = 1 To 4
+            Assert.NotNull(objDrills.NextDrill)
+        Next
+        Assert.False(objDrills.AllDone)
+        Assert.Null(objDrills.NextDrill)
+        Assert.True(objDrills.AllDone)
+        Assert.Equal("Fire", objDrills.NextDrill.Name)
+        Assert.Equal(0, New DayDrillSettings(False, "").DrillNum)
+    End Sub
+
+    <Fact>
+    Public Sub PastBellsAndDrillsAreSkippedAndABellAtADrillsTimePausesTheTimetable()
+        Dim strDrill As String = Controller.At(1200)
+        Using c As Controller = Controller.Started(Controller.Devices(2, 2), Controller.Alarms, Controller.Users,
+                                                   Controller.Bells("A@" & Controller.At(-120) & "^5|B@" & Controller.At(600) & "^5|"),
+                                                   Controller.Drills(False, "1^Fire@" & Controller.At(-300) & "~All Clear@" & Controller.At(-200) & "|2^Lockdown@" & strDrill & "~All Clear@" & Controller.At(1300)))
+            Assert.Contains("Lockdown alarm drill start time: " & strDrill, c.Status())
+            Assert.InRange(CType(c.Get("DrillSchedulingTimer"), System.Windows.Forms.Timer).Interval, 1195000, 1201000)
+            Dim tmrBell As System.Windows.Forms.Timer = CType(c.Get("BellSchedulingTimer"), System.Windows.Forms.Timer)
+            Assert.StartsWith("Next bell time: " & CDate(Controller.At(600)).ToString("HH:mm"), c.Status().Split(vbLf).Last(Function(s) s.StartsWith("Next bell time")))
+            Assert.InRange(tmrBell.Interval, 595000, 601000)
+            Assert.Equal(-1000L, c.Call("GetNextIntervalForBellSchedulingTimer"))
+            Assert.Equal("No more bells in the timetable.", c.LastStatus())
+
+            ' A bell set at the drill's time: the timetable is paused, through the login.
+            c.Sql("UPDATE " & If(Today.Year Mod 2 = 0, "SpecificDayEven", "SpecificDayOdd") & " SET Bell_Settings = ?1, Settings_Adopted = 0", "C@" & strDrill & "^5|")
+            c.Answer("teacher/chalk")
+            Assert.True(CBool(c.Call("SetupBellTimetableAndTimer", Today)))
+            Assert.Equal("* The bell timetable is paused by teacher", c.LastStatus())
+            Assert.False(tmrBell.Enabled)
+        End Using
+    End Sub
+End Class
