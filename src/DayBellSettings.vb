@@ -126,6 +126,7 @@ Public Class DayBellSettings
             Return strBellString
         End Get
         Set(ByVal value As String)
+            strBellString = value
             ' Null or empty drops the parsed bells without parsing.
             If String.IsNullOrEmpty(value) Then
                 intBellNum = 0

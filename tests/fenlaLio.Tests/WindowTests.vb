@@ -30,4 +30,153 @@ Public Class WindowTests
             Assert.Contains("------ End of iBell Controller Plus ------", c.Log())
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Sends an update request as the timetable editor does: WM_COPYDATA whose cbData is the code.
+    ''' </summary>
+    Private Shared Sub RequestUpdate(ByVal c As Controller, ByVal intCode As Integer)
+        Dim ptrData As IntPtr = Runtime.InteropServices.Marshal.AllocHGlobal(IntPtr.Size * 3)
+        Try
+            Runtime.InteropServices.Marshal.WriteIntPtr(ptrData, IntPtr.Zero)
+            Runtime.InteropServices.Marshal.WriteInt32(ptrData, IntPtr.Size, intCode)
+            Runtime.InteropServices.Marshal.WriteIntPtr(ptrData, IntPtr.Size * 2, IntPtr.Zero)
+            c.Call("WndProc", Message.Create(c.Form.Handle, &H4A, IntPtr.Zero, ptrData))
+        Finally
+            Runtime.InteropServices.Marshal.FreeHGlobal(ptrData)
+        End Try
+    End Sub
+
+    Private Shared Function Timer(ByVal c As Controller, ByVal strName As String) As System.Windows.Forms.Timer
+        Return CType(c.Get(strName), System.Windows.Forms.Timer)
+    End Function
+
+    <Fact>
+    Public Sub UpdateRequestsReloadTheirDataOrWaitUntilTheTimetableResumes()
+        Dim strLater As String = Controller.At(1200)
+        Using c As Controller = Controller.Started(Controller.Devices(2, 2), Controller.Alarms, Controller.Users, Controller.Bells("P1@" & Controller.At(900) & "^5|"))
+            c.Answer("teacher/chalk")
+            c.Ctl(Of Button)("btnPauseOrResumeTimetable").PerformClick()
+            RequestUpdate(c, 1)
+            Assert.Equal("Class bell timetable is paused. Updating today's bell timetable is postponed.", c.LastStatus())
+            c.Sql("UPDATE " & If(Today.Year Mod 2 = 0, "SpecificDayEven", "SpecificDayOdd") & " SET Bell_Settings = ?1, Settings_Adopted = 0", "P2@" & strLater & "^5|")
+            c.Ctl(Of Button)("btnPauseOrResumeTimetable").PerformClick()
+            Assert.Equal("Today's bell timetable is updated as requested", c.LastStatus())
+            Assert.Contains("Next bell time: " & CDate(strLater).ToLongTimeString(), c.Status())
+
+            c.Sql("INSERT INTO Alarm (Alarm_Name, IsBell_Alarm, Alarm_Pattern) VALUES ('Flood', 0, 'Fire-Alarm.wav|#1')")
+            RequestUpdate(c, 3)
+            Assert.Equal("Alarm settings are updated as requested.", c.LastStatus())
+            Assert.Contains("Flood", c.Ctl(Of ListBox)("lstboxAlarmNames").Items.Cast(Of String))
+
+            Dim drill() As Object = Controller.Drills(False, "1^Fire@" & strLater & "~All Clear@" & Controller.At(1300))
+            c.Sql(CStr(drill(0)), drill.Skip(1).ToArray())
+            RequestUpdate(c, 4)
+            Assert.Equal("Drill data is updated as requested.", c.LastStatus())
+            Assert.True(Timer(c, "DrillSchedulingTimer").Enabled)
+
+            c.Sql("UPDATE SystemInfo SET Bell_Device_Type = 1")
+            RequestUpdate(c, 5)
+            Assert.Equal("System info is updated as requested.", c.LastStatus())
+            Assert.Equal("Electric Bell", c.Ctl(Of TextBox)("txtboxBellDevice").Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PeriodicChecksFollowTheDatabaseTheTimetableAndTheSystemData()
+        Dim strLater As String = Controller.At(1200)
+        Using c As Controller = Controller.Started(Controller.Devices(2, 2, "/dev/ttyUSB70"), Controller.Bells("P1@" & Controller.At(900) & "^5|"))
+            Dim strFile As String = Path.Combine(c.Root, "Database", "iBellPlusDB.accdb")
+            ' The check reports changes: first it finds the database, then not, then again.
+            File.Move(strFile, strFile & ".away")
+            For Each blnThere In {True, False, True}
+                If blnThere Then File.Move(strFile & ".away", strFile) Else File.Move(strFile, strFile & ".away")
+                Dim intLines As Integer = c.Status().Split(vbLf).Length
+                Timer(c, "DatabaseCheckingTimer").Interval = 100
+                Dim strSeen As String = If(blnThere, "Database is accessible.", "* Warning: Database is Not accessible.")
+                Assert.True(Controller.PumpUntil(Function() c.Status().Split(vbLf).Skip(intLines).Contains(strSeen)))
+            Next
+            c.Sql("UPDATE " & If(Today.Year Mod 2 = 0, "SpecificDayEven", "SpecificDayOdd") & " SET Bell_Settings = ?1, Settings_Adopted = 0", "P2@" & strLater & "^5|")
+            c.Sql("UPDATE SystemInfo SET Bell_Device_Type = 3, Relay_Port = '/dev/ttyUSB69'")
+            Timer(c, "CheckUpdateTimer").Interval = 100
+            Assert.True(Controller.PumpUntil(Function() c.Status().Contains("The bell device was updated to Bell & Speaker")))
+            Assert.Contains("Today's bell timetable is auto-updated.", c.Status())
+            Assert.Contains("Next bell time: " & CDate(strLater).ToLongTimeString(), c.Status())
+            Assert.Contains("The relay port name is changed to /dev/ttyUSB69", c.Status())
+            Assert.Equal(50000, Timer(c, "CheckUpdateTimer").Interval)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MidnightLoadsTomorrowResumesTheSchedulesThenTheLicenceCheckClosesTheController()
+        Dim dtTomorrow As Date = Today.AddDays(1)
+        Using c As Controller = Controller.Started(Controller.Devices(2, 2), Controller.Alarms, Controller.Users,
+                {"INSERT INTO " & If(dtTomorrow.Year Mod 2 = 0, "SpecificDayEven", "SpecificDayOdd") & " (Day_No, Bell_Settings) VALUES (?1, '')", dtTomorrow.DayOfYear, "P1@09:00:00^5|"},
+                Controller.Drills(False, "1^Fire@" & Controller.At(900) & "~All Clear@" & Controller.At(1000)),
+                {"INSERT INTO AlarmDrills (Drill_Date, IsBell_Alarm, Drill_Settings) VALUES (?1, 0, ?2)", dtTomorrow, "Drills|1^Fire@" & Controller.At(60) & "~All Clear@" & Controller.At(120) & "|"})
+            c.Answer("teacher/chalk", "teacher/chalk")
+            c.Ctl(Of Button)("btnPauseOrResumeTimetable").PerformClick()
+            c.Ctl(Of Button)("btnPauseOrResumeDrillSchedule").PerformClick()
+            Dim dictStart As Dictionary(Of Integer, DateTime) = CType(c.Get("ID_ConnetionStartTime_dict"), Dictionary(Of Integer, DateTime))
+            dictStart(7) = Now.AddSeconds(-200)
+
+            Timer(c, "MidnightOperationTimer").Interval = 1
+            Assert.True(Controller.PumpUntil(Function() c.Form.IsDisposed))
+            Assert.Equal({"The application is closing.", "Validating license failed. The application is closing."}, c.Seen)
+            Dim strLog As String = c.Log()
+            Assert.Contains("Drill schedule is resumed at midnight.", strLog)
+            Assert.Contains("Class bell timetable is resumed at midnight.", strLog)
+            Assert.Contains("The bell timetable on " & dtTomorrow.ToShortDateString() & " is loaded.", strLog)
+            Assert.Contains("The drill schedule on " & dtTomorrow.ToShortDateString() & " is loaded.", strLog)
+            Assert.Empty(dictStart)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HideLeavesTheTrayIconWhoseDoubleClickRestoresTheWindow()
+        Using c As New Controller()
+            c.Ctl(Of Button)("btnHide").PerformClick()
+            Assert.False(c.Form.Visible)
+            Dim icon As NotifyIcon = CType(c.Get("iBellControllerIcon"), NotifyIcon)
+            Assert.True(icon.Visible)
+            GetType(NotifyIcon).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(icon, {New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0)})
+            Assert.True(c.Form.Visible)
+            Assert.Equal(FormWindowState.Normal, c.Form.WindowState)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheClockAndDateShowNow()
+        Using c As Controller = Controller.Started(Controller.Devices(2, 2))
+            Controller.Pump(1200)
+            Assert.InRange(Today.Add(CDate(c.Ctl(Of TextBox)("txtboxTime").Text).TimeOfDay), Now.AddSeconds(-2), Now)
+            Assert.Equal(Today.ToString("D"), c.Ctl(Of TextBox)("txtboxDate").Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LogsGoToMonthlyFilesAndOldFilesAreRemoved()
+        Dim strRoot As String = Path.Combine(Path.GetTempPath(), "ibell-log-" & Guid.NewGuid().ToString("N"))
+        Try
+            Dim objLog As New clsMessageLog(strRoot)
+            Dim strMonth As String = "-" & Today.Month & "-" & Today.Year & ".txt"
+            For Each strFile In {"Controller Plus Log/ControllerPlusLog", "Alarm Log/AlarmLog", "Scheduler Plus Log/SchedulerPlusLog"}
+                Assert.True(File.Exists(Path.Combine(strRoot, "Log Files", strFile & strMonth)))
+            Next
+            objLog.TraceLog("Fire alarm applied", "Alarm Log")
+            Assert.StartsWith("Fire alarm applied - ", File.ReadAllText(Path.Combine(strRoot, "Log Files", "Alarm Log", "AlarmLog" & strMonth)))
+
+            Dim strOld As String = Path.Combine(strRoot, "Log Files", "Alarm Log", "AlarmLog-1-2000.txt")
+            File.WriteAllText(strOld, "")
+            File.SetLastWriteTime(strOld, New Date(Today.Year - 2, 1, 1))
+            Dim strLastMonth As String = Path.Combine(strRoot, "Log Files", "Alarm Log", "AlarmLog-last.txt")
+            File.WriteAllText(strLastMonth, "")
+            File.SetLastWriteTime(strLastMonth, Today.AddMonths(-1))
+            objLog.ManageSystemLogfiles(Today)
+            Assert.False(File.Exists(strOld))
+            Assert.True(File.Exists(strLastMonth))
+            Assert.True(File.Exists(Path.Combine(strRoot, "Log Files", "Alarm Log", "AlarmLog" & strMonth)))
+        Finally
+            Directory.Delete(strRoot, True)
+        End Try
+    End Sub
 End Class
