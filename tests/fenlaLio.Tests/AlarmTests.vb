@@ -16,7 +16,7 @@ Public Class AlarmTests
     <Fact>
     Public Sub PausingTheTimetableAsksForALoginAndResumingSchedulesTheNextBell()
         Using relay As New Relay("/dev/ttyUSB81"),
-              c As Controller = Controller.Started(Controller.Devices(1, 1, relay.Port), Controller.Users, Controller.Bells("P1@" & Controller.At(900) & "^5|"))
+              c As Controller = Controller.Started(Controller.Devices(1, 1, relay.Port), Controller.Users, Controller.Bells("P1@" & Controller.At(240) & "^5|"))
             Dim btn As Button = c.Ctl(Of Button)("btnPauseOrResumeTimetable")
             c.Answer("Cancel")
             btn.PerformClick()
@@ -49,7 +49,7 @@ Public Class AlarmTests
     <Fact>
     Public Sub ABellDrillPausesTheTimetableRingsItsLoopsThenAllClearAndTheTimetableResumes()
         Using relay As New Relay("/dev/ttyUSB82"),
-              c As Controller = Controller.Started(Controller.Devices(1, 1, relay.Port), Controller.Alarms, Controller.Bells("P1@" & Controller.At(900) & "^5|"),
+              c As Controller = Controller.Started(Controller.Devices(1, 1, relay.Port), Controller.Alarms, Controller.Bells("P1@" & Controller.At(240) & "^5|"),
                                                    Controller.Drills(True, "1^Fire@" & Controller.At(3) & "~All Clear@" & Controller.At(10)))
             Assert.True(Controller.PumpUntil(Function() c.Status().Contains("Fire drill alarm finished.")))
             Assert.Contains("* The bell timetable is paused for running an alarm drill.", c.Status())
@@ -66,7 +66,7 @@ Public Class AlarmTests
 
     <Fact>
     Public Sub AnAudioDrillPlaysItsFileForItsLoopsThenAllClearAndTheTimetableResumes()
-        Using c As Controller = Controller.Started(Controller.Devices(2, 2), Controller.Alarms, Controller.Bells("P1@" & Controller.At(900) & "^5|"),
+        Using c As Controller = Controller.Started(Controller.Devices(2, 2), Controller.Alarms, Controller.Bells("P1@" & Controller.At(240) & "^5|"),
                                                    Controller.Drills(False, "1^Fire@" & Controller.At(2) & "~All Clear@" & Controller.At(7)))
             Dim strAudio As String = c.Root & "\Audio Files\"
             Assert.True(Controller.PumpUntil(Function() c.Output.ToString().Contains("playing " & strAudio & "Fire-Alarm.wav")))
@@ -84,7 +84,7 @@ Public Class AlarmTests
     Public Sub PausingTheDrillScheduleCancelsTheDrillAndResumingReloadsTodaysDrills()
         Using relay As New Relay("/dev/ttyUSB83"),
               c As Controller = Controller.Started(Controller.Devices(1, 1, relay.Port), Controller.Alarms, Controller.Users,
-                                                   Controller.Drills(True, "1^Fire@" & Controller.At(2) & "~All Clear@" & Controller.At(20) & "|2^Lockdown@" & Controller.At(900) & "~All Clear@" & Controller.At(1000)))
+                                                   Controller.Drills(True, "1^Fire@" & Controller.At(2) & "~All Clear@" & Controller.At(20) & "|2^Lockdown@" & Controller.At(240) & "~All Clear@" & Controller.At(270)))
             Dim btn As Button = c.Ctl(Of Button)("btnPauseOrResumeDrillSchedule")
             Assert.True(Controller.PumpUntil(Function() Rings(relay) > 0))
             c.Answer("teacher/chalk")
@@ -114,7 +114,7 @@ Public Class AlarmTests
     <Fact>
     Public Sub FireAndLockdownAskFirstThenPauseEverythingAndRunUntilCleared()
         Using relay As New Relay("/dev/ttyUSB84"),
-              c As Controller = Controller.Started(Controller.Devices(1, 3, relay.Port), Controller.Alarms, Controller.Bells("P1@" & Controller.At(900) & "^5|"))
+              c As Controller = Controller.Started(Controller.Devices(1, 3, relay.Port), Controller.Alarms, Controller.Bells("P1@" & Controller.At(240) & "^5|"))
             Dim strAudio As String = c.Root & "\Audio Files\"
             c.Answer("No")
             c.Ctl(Of Button)("btnFire").PerformClick()
@@ -180,7 +180,7 @@ Public Class AlarmTests
     <Fact>
     Public Sub ClearAlarmStopsWhatRunsOffersAllClearAndTheSchedulesResume()
         Using relay As New Relay("/dev/ttyUSB86"),
-              c As Controller = Controller.Started(Controller.Devices(1, 1, relay.Port), Controller.Alarms, Controller.Bells("P1@" & Controller.At(900) & "^5|"),
+              c As Controller = Controller.Started(Controller.Devices(1, 1, relay.Port), Controller.Alarms, Controller.Bells("P1@" & Controller.At(240) & "^5|"),
                                                    {"UPDATE Alarm SET Alarm_Pattern = '1+1|#5' WHERE Alarm_Name = 'All Clear'"})
             Dim btnClear As Button = c.Ctl(Of Button)("btnClearAlarm")
             c.Answer("Yes")

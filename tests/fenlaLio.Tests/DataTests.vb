@@ -7,7 +7,7 @@ Public Class DataTests
 
     <Fact>
     Public Sub TodaysRowOfTheYearsTableIsLoadedAndMarkedAdopted()
-        Dim dtBell As Date = CDate(Now.AddMinutes(10).ToString("HH:mm:ss"))
+        Dim dtBell As Date = CDate(Now.AddMinutes(4).ToString("HH:mm:ss"))
         Using c As New Controller()
             Controller.MakeDatabase(c.Root, {"UPDATE SystemInfo SET Bell_Device_Type = 2, Alarm_Device_Type = 2"},
                 {"INSERT INTO " & strYearTable & " (Day_No, Bell_Settings) VALUES (?1, ?2)", Today.DayOfYear, "Period 1@" & dtBell.ToString("HH:mm:ss") & "^5|"},
@@ -20,7 +20,7 @@ Public Class DataTests
             Assert.False(CBool(c.Sql("SELECT Settings_Adopted FROM " & strOtherTable)))
             Dim tmrBell As System.Windows.Forms.Timer = CType(c.Get("BellSchedulingTimer"), System.Windows.Forms.Timer)
             Assert.True(tmrBell.Enabled)
-            Assert.InRange(tmrBell.Interval, 590000, 601000)
+            Assert.InRange(tmrBell.Interval, 230000, 241000)
 
             ' The row changed to a day with no bells.
             c.Sql("UPDATE " & strYearTable & " SET Bell_Settings = '', Settings_Adopted = 0")

@@ -39,7 +39,7 @@ Public Class RelayTests
     <Fact>
     Public Sub AScheduledBellRingsTheRelayAtItsTimeForItsDuration()
         Dim dtBell As Date = Now.AddSeconds(3)
-        Dim strBells As String = "Period 1@" & dtBell.ToString("HH:mm:ss") & "^2|Period 2@" & dtBell.AddMinutes(15).ToString("HH:mm:ss") & "^5|"
+        Dim strBells As String = "Period 1@" & dtBell.ToString("HH:mm:ss") & "^2|Period 2@" & dtBell.AddMinutes(4).ToString("HH:mm:ss") & "^5|"
         Using relay As New Relay("/dev/ttyUSB92"), c As Controller = Started(relay.Port, 1,
                 {"INSERT INTO " & If(Today.Year Mod 2 = 0, "SpecificDayEven", "SpecificDayOdd") & " (Day_No, Bell_Settings) VALUES (?1, ?2)", Today.DayOfYear, strBells})
             Assert.True(Controller.PumpUntil(Function() relay.Commands().Contains("relay on")))
@@ -47,7 +47,7 @@ Public Class RelayTests
             Assert.InRange(dtRang, dtBell.AddSeconds(-1), dtBell.AddSeconds(2))
             Assert.True(Controller.PumpUntil(Function() relay.Commands().Contains("relay off")))
             Assert.InRange(Now.Subtract(dtRang).TotalSeconds, 1.5, 3.5)
-            Assert.Contains("Next bell time: " & dtBell.AddMinutes(15).ToString("HH:mm:ss"), c.Status())
+            Assert.Contains("Next bell time: " & dtBell.AddMinutes(4).ToString("HH:mm:ss"), c.Status())
         End Using
     End Sub
 

@@ -42,15 +42,15 @@ Public Class RulesTests
 
     <Fact>
     Public Sub PastBellsAndDrillsAreSkippedAndABellAtADrillsTimePausesTheTimetable()
-        Dim strDrill As String = Controller.At(1200)
+        Dim strDrill As String = Controller.At(300)
         Using c As Controller = Controller.Started(Controller.Devices(2, 2), Controller.Alarms, Controller.Users,
-                                                   Controller.Bells("A@" & Controller.At(-120) & "^5|B@" & Controller.At(600) & "^5|"),
-                                                   Controller.Drills(False, "1^Fire@" & Controller.At(-300) & "~All Clear@" & Controller.At(-200) & "|2^Lockdown@" & strDrill & "~All Clear@" & Controller.At(1300)))
+                                                   Controller.Bells("A@" & Controller.At(-60) & "^5|B@" & Controller.At(200) & "^5|"),
+                                                   Controller.Drills(False, "1^Fire@" & Controller.At(-100) & "~All Clear@" & Controller.At(-90) & "|2^Lockdown@" & strDrill & "~All Clear@" & Controller.At(330)))
             Assert.Contains("Lockdown alarm drill start time: " & strDrill, c.Status())
-            Assert.InRange(CType(c.Get("DrillSchedulingTimer"), System.Windows.Forms.Timer).Interval, 1195000, 1201000)
+            Assert.InRange(CType(c.Get("DrillSchedulingTimer"), System.Windows.Forms.Timer).Interval, 295000, 301000)
             Dim tmrBell As System.Windows.Forms.Timer = CType(c.Get("BellSchedulingTimer"), System.Windows.Forms.Timer)
-            Assert.StartsWith("Next bell time: " & CDate(Controller.At(600)).ToString("HH:mm"), c.Status().Split(vbLf).Last(Function(s) s.StartsWith("Next bell time")))
-            Assert.InRange(tmrBell.Interval, 595000, 601000)
+            Assert.StartsWith("Next bell time: " & CDate(Controller.At(200)).ToString("HH:mm"), c.Status().Split(vbLf).Last(Function(s) s.StartsWith("Next bell time")))
+            Assert.InRange(tmrBell.Interval, 195000, 201000)
             Assert.Equal(-1000L, c.Call("GetNextIntervalForBellSchedulingTimer"))
             Assert.Equal("No more bells in the timetable.", c.LastStatus())
 

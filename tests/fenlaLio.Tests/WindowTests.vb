@@ -52,8 +52,8 @@ Public Class WindowTests
 
     <Fact>
     Public Sub UpdateRequestsReloadTheirDataOrWaitUntilTheTimetableResumes()
-        Dim strLater As String = Controller.At(1200)
-        Using c As Controller = Controller.Started(Controller.Devices(2, 2), Controller.Alarms, Controller.Users, Controller.Bells("P1@" & Controller.At(900) & "^5|"))
+        Dim strLater As String = Controller.At(300)
+        Using c As Controller = Controller.Started(Controller.Devices(2, 2), Controller.Alarms, Controller.Users, Controller.Bells("P1@" & Controller.At(240) & "^5|"))
             c.Answer("teacher/chalk")
             c.Ctl(Of Button)("btnPauseOrResumeTimetable").PerformClick()
             RequestUpdate(c, 1)
@@ -68,7 +68,7 @@ Public Class WindowTests
             Assert.Equal("Alarm settings are updated as requested.", c.LastStatus())
             Assert.Contains("Flood", c.Ctl(Of ListBox)("lstboxAlarmNames").Items.Cast(Of String))
 
-            Dim drill() As Object = Controller.Drills(False, "1^Fire@" & strLater & "~All Clear@" & Controller.At(1300))
+            Dim drill() As Object = Controller.Drills(False, "1^Fire@" & strLater & "~All Clear@" & Controller.At(330))
             c.Sql(CStr(drill(0)), drill.Skip(1).ToArray())
             RequestUpdate(c, 4)
             Assert.Equal("Drill data is updated as requested.", c.LastStatus())
@@ -83,8 +83,8 @@ Public Class WindowTests
 
     <Fact>
     Public Sub PeriodicChecksFollowTheDatabaseTheTimetableAndTheSystemData()
-        Dim strLater As String = Controller.At(1200)
-        Using c As Controller = Controller.Started(Controller.Devices(2, 2, "/dev/ttyUSB70"), Controller.Bells("P1@" & Controller.At(900) & "^5|"))
+        Dim strLater As String = Controller.At(300)
+        Using c As Controller = Controller.Started(Controller.Devices(2, 2, "/dev/ttyUSB70"), Controller.Bells("P1@" & Controller.At(240) & "^5|"))
             Dim strFile As String = Path.Combine(c.Root, "Database", "iBellPlusDB.accdb")
             ' The check reports changes: first it finds the database, then not, then again.
             File.Move(strFile, strFile & ".away")
@@ -111,7 +111,7 @@ Public Class WindowTests
         Dim dtTomorrow As Date = Today.AddDays(1)
         Using c As Controller = Controller.Started(Controller.Devices(2, 2), Controller.Alarms, Controller.Users,
                 {"INSERT INTO " & If(dtTomorrow.Year Mod 2 = 0, "SpecificDayEven", "SpecificDayOdd") & " (Day_No, Bell_Settings) VALUES (?1, '')", dtTomorrow.DayOfYear, "P1@09:00:00^5|"},
-                Controller.Drills(False, "1^Fire@" & Controller.At(900) & "~All Clear@" & Controller.At(1000)),
+                Controller.Drills(False, "1^Fire@" & Controller.At(240) & "~All Clear@" & Controller.At(270)),
                 {"INSERT INTO AlarmDrills (Drill_Date, IsBell_Alarm, Drill_Settings) VALUES (?1, 0, ?2)", dtTomorrow, "Drills|1^Fire@" & Controller.At(60) & "~All Clear@" & Controller.At(120) & "|"})
             c.Answer("teacher/chalk", "teacher/chalk")
             c.Ctl(Of Button)("btnPauseOrResumeTimetable").PerformClick()
