@@ -76,8 +76,8 @@ Partial Public Class fenlaLio
                 If objAlarmBellSettings.NextBellItem IsNot Nothing Then
                     lngBellRingMilliSeconds = objAlarmBellSettings.CurrentBellItem.RingDurationMilliSec
                 Else
-                    ' If loops are left after this one, start again from the first item. If none are left, the
-                    ' sequence is finished and the timer is stopped.
+                    ' If loops are left after this one, start again from the first item. If none
+                    ' are left, the sequence is finished and the timer is stopped.
                     If objAlarmBellSettings.LoopNumLeft > 1 Then
                         objAlarmBellSettings.ResetAlarmItemIndex()
                         lngBellRingMilliSeconds = objAlarmBellSettings.NextBellItem.RingDurationMilliSec
