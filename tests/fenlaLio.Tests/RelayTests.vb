@@ -37,16 +37,17 @@ Public Class RelayTests
     End Sub
 
     <Fact>
-    Public Sub AScheduledBellRingsTheRelayAtItsTimeForItsDuration()
+    Public Sub AScheduledBellRingsTheRelayAndTheRingtoneAtItsTimeForItsDuration()
         Dim dtBell As Date = Now.AddSeconds(3)
-        Dim strBells As String = "Period 1@" & dtBell.ToString("HH:mm:ss") & "^2|Period 2@" & dtBell.AddMinutes(4).ToString("HH:mm:ss") & "^5|"
-        Using relay As New Relay("/dev/ttyUSB92"), c As Controller = Started(relay.Port, 1,
-                {"INSERT INTO " & If(Today.Year Mod 2 = 0, "SpecificDayEven", "SpecificDayOdd") & " (Day_No, Bell_Settings) VALUES (?1, ?2)", Today.DayOfYear, strBells})
+        Using relay As New Relay("/dev/ttyUSB92"), c As Controller = Started(relay.Port, 3,
+                Controller.Bells("Period 1@" & dtBell.ToString("HH:mm:ss") & "^2|Period 2@" & dtBell.AddMinutes(4).ToString("HH:mm:ss") & "^5|"))
             Assert.True(Controller.PumpUntil(Function() relay.Commands().Contains("relay on")))
             Dim dtRang As Date = Now
             Assert.InRange(dtRang, dtBell.AddSeconds(-1), dtBell.AddSeconds(2))
+            Assert.Contains("playing " & c.Root & "\Audio Files\BellRingtone.wav", c.Output.ToString())
             Assert.True(Controller.PumpUntil(Function() relay.Commands().Contains("relay off")))
             Assert.InRange(Now.Subtract(dtRang).TotalSeconds, 1.5, 3.5)
+            Assert.Contains("stopped " & c.Root & "\Audio Files\BellRingtone.wav", c.Output.ToString())
             Assert.Contains("Next bell time: " & dtBell.AddMinutes(4).ToString("HH:mm:ss"), c.Status())
         End Using
     End Sub
