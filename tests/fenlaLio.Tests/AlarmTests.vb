@@ -5,10 +5,6 @@ Imports System.Drawing
 ''' </summary>
 Public Class AlarmTests
 
-    Private Shared Function Timer(ByVal c As Controller, ByVal strName As String) As System.Windows.Forms.Timer
-        Return CType(c.Get(strName), System.Windows.Forms.Timer)
-    End Function
-
     Private Shared Function Rings(ByVal relay As Relay) As Integer
         Return relay.Commands().Where(Function(s) s = "relay on").Count()
     End Function
@@ -21,18 +17,18 @@ Public Class AlarmTests
             c.Answer("Cancel")
             btn.PerformClick()
             Assert.Contains("Login to pause the bell timetable is cancelled or failed.", c.Status())
-            Assert.True(Timer(c, "BellSchedulingTimer").Enabled)
+            Assert.True(c.Timer("BellSchedulingTimer").Enabled)
 
             c.Answer("teacher/chalk")
             btn.PerformClick()
             Assert.Contains("* The bell timetable is paused by teacher", c.Status())
-            Assert.False(Timer(c, "BellSchedulingTimer").Enabled)
+            Assert.False(c.Timer("BellSchedulingTimer").Enabled)
             Assert.Equal("Resume Bell Timetable", btn.Text)
-            Assert.Equal(Color.FromArgb(255, 255, 0), CType(c.Ctl(Of PictureBox)("pctrboxIndictorRGY").Image, Bitmap).GetPixel(5, 5))
+            Assert.Equal(Color.FromArgb(255, 255, 0), c.Light())
 
             btn.PerformClick()
             Assert.Equal("Class bell timetable is resumed.", c.LastStatus())
-            Assert.True(Timer(c, "BellSchedulingTimer").Enabled)
+            Assert.True(c.Timer("BellSchedulingTimer").Enabled)
             Assert.Equal("Pause Bell Timetable", btn.Text)
 
             ' A drill running: the timetable pauses without a login and cannot be resumed by hand.
@@ -59,7 +55,7 @@ Public Class AlarmTests
             Assert.Equal(3, Rings(relay))
             Assert.True(Controller.PumpUntil(Function() c.Status().Contains("Class bell timetable is resumed.")))
             Assert.Equal("relay off", relay.Commands().Last())
-            Assert.True(Timer(c, "BellSchedulingTimer").Enabled)
+            Assert.True(c.Timer("BellSchedulingTimer").Enabled)
             Assert.False(c.Ctl(Of Button)("btnPauseOrResumeDrillSchedule").Enabled)
         End Using
     End Sub
@@ -91,7 +87,7 @@ Public Class AlarmTests
             btn.PerformClick()
             Assert.Contains("The drill is stopped by user.", c.Status())
             Assert.Contains("* The drill schedule is paused by teacher", c.Status())
-            Assert.False(Timer(c, "DrillSchedulingTimer").Enabled)
+            Assert.False(c.Timer("DrillSchedulingTimer").Enabled)
             Controller.Pump(3000)
             Assert.Equal(1, Rings(relay))
             Assert.Equal("relay off", relay.Commands().Last())
@@ -99,7 +95,7 @@ Public Class AlarmTests
             btn.PerformClick()
             Assert.Contains("Lockdown alarm drill start time: ", c.Status())
             Assert.Equal("The drill schedule is resumed.", c.LastStatus())
-            Assert.True(Timer(c, "DrillSchedulingTimer").Enabled)
+            Assert.True(c.Timer("DrillSchedulingTimer").Enabled)
 
             ' With no drills left for today.
             c.Sql("DELETE FROM AlarmDrills")
@@ -205,7 +201,7 @@ Public Class AlarmTests
             Assert.Contains("All-Clear is stopped by a local user", c.Status())
             Assert.True(Controller.PumpUntil(Function() c.Status().Contains("The drill schedule is resumed.")))
             Assert.Contains("Class bell timetable is resumed automatically.", c.Status())
-            Assert.True(Timer(c, "BellSchedulingTimer").Enabled)
+            Assert.True(c.Timer("BellSchedulingTimer").Enabled)
 
             ' Nothing running: All-Clear is offered.
             c.Answer("Yes")

@@ -100,9 +100,12 @@ Public Class Controller
         Return {"UPDATE SystemInfo SET Bell_Device_Type = ?1, Alarm_Device_Type = ?2, Relay_Port = ?3", intBell, intAlarm, strPort}
     End Function
 
+    ''' <summary>The timetable table of today's year: even years have their own.</summary>
+    Public Shared ReadOnly DayTable As String = If(Today.Year Mod 2 = 0, "SpecificDayEven", "SpecificDayOdd")
+
     ''' <summary>Today's row of the year's timetable, with bells as "name@HH:mm:ss^seconds|...".</summary>
     Public Shared Function Bells(ByVal strBells As String) As Object()
-        Return {"INSERT INTO " & If(Today.Year Mod 2 = 0, "SpecificDayEven", "SpecificDayOdd") & " (Day_No, Bell_Settings) VALUES (?1, ?2)", Today.DayOfYear, strBells}
+        Return {"INSERT INTO " & DayTable & " (Day_No, Bell_Settings) VALUES (?1, ?2)", Today.DayOfYear, strBells}
     End Function
 
     ''' <summary>Today's drill row, with drills as "n^Alarm@HH:mm:ss~All Clear@HH:mm:ss|...".</summary>
@@ -195,9 +198,8 @@ Public Class Controller
     End Sub
 
     Private Sub StartTimer(ByVal strName As String, ByVal intInterval As Integer)
-        Dim tmr As System.Windows.Forms.Timer = CType([Get](strName), System.Windows.Forms.Timer)
-        tmr.Interval = intInterval
-        tmr.Start()
+        Timer(strName).Interval = intInterval
+        Timer(strName).Start()
     End Sub
 
     Public Function [Get](ByVal strName As String) As Object
@@ -220,6 +222,15 @@ Public Class Controller
 
     Public Function Ctl(Of T As Control)(ByVal strName As String) As T
         Return CType([Get](strName), T)
+    End Function
+
+    Public Function Timer(ByVal strName As String) As System.Windows.Forms.Timer
+        Return CType([Get](strName), System.Windows.Forms.Timer)
+    End Function
+
+    ''' <summary>The colour of the traffic light.</summary>
+    Public Function Light() As System.Drawing.Color
+        Return CType(Ctl(Of PictureBox)("pctrboxIndictorRGY").Image, System.Drawing.Bitmap).GetPixel(5, 5)
     End Function
 
     Public Function Status() As String

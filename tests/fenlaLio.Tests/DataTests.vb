@@ -2,35 +2,31 @@
 ''' Today's bell timetable and the alarm list, read from the database.
 ''' </summary>
 Public Class DataTests
-    Private Shared ReadOnly strYearTable As String = If(Today.Year Mod 2 = 0, "SpecificDayEven", "SpecificDayOdd")
     Private Shared ReadOnly strOtherTable As String = If(Today.Year Mod 2 = 0, "SpecificDayOdd", "SpecificDayEven")
 
     <Fact>
     Public Sub TodaysRowOfTheYearsTableIsLoadedAndMarkedAdopted()
         Dim dtBell As Date = CDate(Now.AddMinutes(4).ToString("HH:mm:ss"))
-        Using c As New Controller()
-            Controller.MakeDatabase(c.Root, {"UPDATE SystemInfo SET Bell_Device_Type = 2, Alarm_Device_Type = 2"},
-                {"INSERT INTO " & strYearTable & " (Day_No, Bell_Settings) VALUES (?1, ?2)", Today.DayOfYear, "Period 1@" & dtBell.ToString("HH:mm:ss") & "^5|"},
+        Using c As Controller = Controller.Started(Controller.Devices(2, 2), Controller.Bells("Period 1@" & dtBell.ToString("HH:mm:ss") & "^5|"),
                 {"INSERT INTO " & strOtherTable & " (Day_No, Bell_Settings) VALUES (?1, ?2)", Today.DayOfYear, "Other@" & dtBell.AddMinutes(1).ToString("HH:mm:ss") & "^5|"})
-            c.Start()
             Assert.Contains("The bell timetable on " & Today.ToShortDateString & " was loaded.", c.Status())
             Assert.Contains("Next bell time: " & dtBell.ToLongTimeString() & " " & Today.ToString("d"), c.Status())
-            Assert.True(CBool(c.Sql("SELECT Settings_Adopted FROM " & strYearTable)))
-            Assert.Equal(Today, CDate(c.Sql("SELECT Update_Date FROM " & strYearTable)))
+            Assert.True(CBool(c.Sql("SELECT Settings_Adopted FROM " & Controller.DayTable)))
+            Assert.Equal(Today, CDate(c.Sql("SELECT Update_Date FROM " & Controller.DayTable)))
             Assert.False(CBool(c.Sql("SELECT Settings_Adopted FROM " & strOtherTable)))
             Dim tmrBell As System.Windows.Forms.Timer = CType(c.Get("BellSchedulingTimer"), System.Windows.Forms.Timer)
             Assert.True(tmrBell.Enabled)
             Assert.InRange(tmrBell.Interval, 230000, 241000)
 
             ' The row changed to a day with no bells.
-            c.Sql("UPDATE " & strYearTable & " SET Bell_Settings = '', Settings_Adopted = 0")
+            c.Sql("UPDATE " & Controller.DayTable & " SET Bell_Settings = '', Settings_Adopted = 0")
             Assert.True(CBool(c.Call("SetupBellTimetableAndTimer", Today)))
             Assert.Contains("The bell timetable on " & Today.ToShortDateString & " was not set.", c.Status())
             Assert.Contains("No class bell settings on " & Today.ToString("d"), c.Status())
             Assert.False(tmrBell.Enabled)
 
             ' No row for today.
-            c.Sql("DELETE FROM " & strYearTable)
+            c.Sql("DELETE FROM " & Controller.DayTable)
             Assert.False(CBool(c.Call("SetupBellTimetableAndTimer", Today)))
             Assert.Contains("* The bell timetable on " & Today.ToShortDateString & " was not found.", c.Status())
         End Using
@@ -38,11 +34,9 @@ Public Class DataTests
 
     <Fact>
     Public Sub AlarmNamesAreListedByDeviceTypeAndTheirRowsMarkedAdopted()
-        Using c As New Controller()
-            Controller.MakeDatabase(c.Root, {"UPDATE SystemInfo SET Bell_Device_Type = 2, Alarm_Device_Type = 1"},
+        Using c As Controller = Controller.Started(Controller.Devices(2, 1),
                 {"INSERT INTO Alarm (Alarm_Name, IsBell_Alarm, Alarm_Pattern) VALUES ('Fire', 1, '3+1|#2'), ('Lockdown', 1, '1+1|#3'), ('All Clear', 1, '5+0|#1'), ('Earthquake', 1, '2+2|#1')"},
                 {"INSERT INTO Alarm (Alarm_Name, IsBell_Alarm, Alarm_Pattern) VALUES ('Fire', 0, 'Fire-Alarm.wav|#2'), ('Evacuate', 0, 'Fire-Alarm.wav|#1')"})
-            c.Start()
             Dim lstNames As ListBox = c.Ctl(Of ListBox)("lstboxAlarmNames")
             Assert.Equal({"Earthquake"}, lstNames.Items.Cast(Of String))
             Assert.True(c.Ctl(Of Button)("btnFire").Enabled)

@@ -5,7 +5,7 @@ Public Class LoginTests
 
     Private Shared Function Started() As Controller
         Dim c As New Controller()
-        Controller.MakeDatabase(c.Root, {"INSERT INTO UserAccount (User_Name, Pass_word, User_Type) VALUES ('Teacher', 'chalk', 1), ('Administrator', 'key', 3)"})
+        Controller.MakeDatabase(c.Root, Controller.Users)
         c.Get("objSystemInfo").CheckDatabase()
         Return c
     End Function

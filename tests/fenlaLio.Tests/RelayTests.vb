@@ -5,21 +5,9 @@ Imports System.Drawing
 ''' </summary>
 Public Class RelayTests
 
-    Private Shared Function Started(ByVal strPort As String, ByVal intBellDevice As Integer, ParamArray statements()() As Object) As Controller
-        Dim c As New Controller()
-        Dim system() As Object = {"UPDATE SystemInfo SET Bell_Device_Type = ?1, Alarm_Device_Type = 1, Relay_Port = ?2", intBellDevice, strPort}
-        Controller.MakeDatabase(c.Root, statements.Prepend(system).ToArray())
-        c.Start()
-        Return c
-    End Function
-
-    Private Shared Function Light(ByVal c As Controller) As Color
-        Return CType(c.Ctl(Of PictureBox)("pctrboxIndictorRGY").Image, Bitmap).GetPixel(5, 5)
-    End Function
-
     <Fact>
     Public Sub RingAndStopBellSwitchTheRelayAndOnBellAndSpeakerTheRingtoneToo()
-        Using relay As New Relay("/dev/ttyUSB91"), c As Controller = Started(relay.Port, 1)
+        Using relay As New Relay("/dev/ttyUSB91"), c As Controller = Controller.Started(Controller.Devices(1, 1, relay.Port))
             Dim btn As Button = c.Ctl(Of Button)("btnRingOrStopBell")
             btn.PerformClick()
             btn.PerformClick()
@@ -39,7 +27,7 @@ Public Class RelayTests
     <Fact>
     Public Sub AScheduledBellRingsTheRelayAndTheRingtoneAtItsTimeForItsDuration()
         Dim dtBell As Date = Now.AddSeconds(3)
-        Using relay As New Relay("/dev/ttyUSB92"), c As Controller = Started(relay.Port, 3,
+        Using relay As New Relay("/dev/ttyUSB92"), c As Controller = Controller.Started(Controller.Devices(3, 1, relay.Port),
                 Controller.Bells("Period 1@" & dtBell.ToString("HH:mm:ss") & "^2|Period 2@" & dtBell.AddMinutes(4).ToString("HH:mm:ss") & "^5|"))
             Assert.True(Controller.PumpUntil(Function() relay.Commands().Contains("relay on")))
             Dim dtRang As Date = Now
@@ -55,12 +43,12 @@ Public Class RelayTests
     <Fact>
     Public Sub UnpluggingAndPluggingTheRelayIsReportedAndShown()
         Using relay As New Relay("/dev/ttyUSB93", blnPlugIn:=False),
-              c As Controller = Started(relay.Port, 1, {"INSERT INTO Alarm (Alarm_Name, IsBell_Alarm, Alarm_Pattern) VALUES ('Fire', 1, '3+1|#2')"})
+              c As Controller = Controller.Started(Controller.Devices(1, 1, relay.Port), {"INSERT INTO Alarm (Alarm_Name, IsBell_Alarm, Alarm_Pattern) VALUES ('Fire', 1, '3+1|#2')"})
             Dim btn As Button = c.Ctl(Of Button)("btnRingOrStopBell")
             Assert.Contains("* USB relay is Not connnected.", c.Status())
             Assert.Equal("Bell Alarm Fault", c.Ctl(Of Label)("lblAlarmWarning").Text)
             Assert.False(btn.Enabled)
-            Assert.Equal(Color.FromArgb(255, 0, 0), Light(c))
+            Assert.Equal(Color.FromArgb(255, 0, 0), c.Light())
 
             ' Plugged in: Windows tells the window of the device's arrival.
             relay.PlugIn()
@@ -69,7 +57,7 @@ Public Class RelayTests
             Assert.Contains("USB relay is connnected.", c.Status())
             Assert.Equal("", c.Ctl(Of Label)("lblAlarmWarning").Text)
             Assert.True(btn.Enabled)
-            Assert.Equal(Color.FromArgb(0, 160, 0), Light(c))
+            Assert.Equal(Color.FromArgb(0, 160, 0), c.Light())
 
             ' Unplugged: the relay check finds it gone.
             relay.Unplug()
@@ -77,7 +65,7 @@ Public Class RelayTests
             tmrRelay.Interval = 100
             Assert.True(Controller.PumpUntil(Function() Not btn.Enabled))
             Assert.EndsWith("* USB relay is Not connnected." & vbLf & "---------------------------------------------------------------------------------", c.Status())
-            Assert.Equal(Color.FromArgb(255, 0, 0), Light(c))
+            Assert.Equal(Color.FromArgb(255, 0, 0), c.Light())
             Assert.Equal(10000, tmrRelay.Interval)
         End Using
     End Sub

@@ -55,7 +55,7 @@ Public Class RulesTests
             Assert.Equal("No more bells in the timetable.", c.LastStatus())
 
             ' A bell set at the drill's time: the timetable is paused, through the login.
-            c.Sql("UPDATE " & If(Today.Year Mod 2 = 0, "SpecificDayEven", "SpecificDayOdd") & " SET Bell_Settings = ?1, Settings_Adopted = 0", "C@" & strDrill & "^5|")
+            c.Sql("UPDATE " & Controller.DayTable & " SET Bell_Settings = ?1, Settings_Adopted = 0", "C@" & strDrill & "^5|")
             c.Answer("teacher/chalk")
             Assert.True(CBool(c.Call("SetupBellTimetableAndTimer", Today)))
             Assert.Equal("* The bell timetable is paused by teacher", c.LastStatus())

@@ -27,9 +27,7 @@ Public Class StartTests
 
     <Fact>
     Public Sub AnUnknownBellDeviceTypeClosesTheController()
-        Using c As New Controller()
-            Controller.MakeDatabase(c.Root, {"UPDATE SystemInfo SET Bell_Device_Type = ?1", 7})
-            c.Start()
+        Using c As Controller = Controller.Started({"UPDATE SystemInfo SET Bell_Device_Type = ?1", 7})
             Assert.Contains("Unknown bell device type 7", c.Log())
             Assert.True(Controller.PumpUntil(Function() c.Form.IsDisposed))
         End Using
@@ -37,9 +35,7 @@ Public Class StartTests
 
     <Fact>
     Public Sub DeviceSetUpShowsTheDevicesAndTheirStatus()
-        Using c As New Controller()
-            Controller.MakeDatabase(c.Root, {"UPDATE SystemInfo SET Bell_Device_Type = 3, Alarm_Device_Type = 1, Relay_Port = ?1", "/dev/ttyUSB77"})
-            c.Start()
+        Using c As Controller = Controller.Started(Controller.Devices(3, 1, "/dev/ttyUSB77"))
             Assert.Equal("Bell & Speaker", c.Ctl(Of TextBox)("txtboxBellDevice").Text)
             Assert.Equal("Electric Bell", c.Ctl(Of TextBox)("txtboxAlarmDevice").Text)
             Assert.Contains("USB Serial Port (/dev/ttyUSB77) for the USB relay was not found. " & vbNewLine & "Please make sure the USB relay is plugged in.", c.Seen)

@@ -5,10 +5,7 @@ Public Class WindowTests
 
     <Fact>
     Public Sub ExitControllerNeedsTheAdministratorThenStopsTheRelayAndCloses()
-        Using relay As New Relay("/dev/ttyUSB94"), c As New Controller()
-            Controller.MakeDatabase(c.Root, {"UPDATE SystemInfo SET Bell_Device_Type = 1, Alarm_Device_Type = 1, Relay_Port = ?1", relay.Port},
-                {"INSERT INTO UserAccount (User_Name, Pass_word, User_Type) VALUES ('Teacher', 'chalk', 2), ('Administrator', 'key', 3)"})
-            c.Start()
+        Using relay As New Relay("/dev/ttyUSB94"), c As Controller = Controller.Started(Controller.Devices(1, 1, relay.Port), Controller.Users)
             Dim btnExit As Button = c.Ctl(Of Button)("btnExitController")
 
             c.Answer("No")
@@ -46,10 +43,6 @@ Public Class WindowTests
         End Try
     End Sub
 
-    Private Shared Function Timer(ByVal c As Controller, ByVal strName As String) As System.Windows.Forms.Timer
-        Return CType(c.Get(strName), System.Windows.Forms.Timer)
-    End Function
-
     <Fact>
     Public Sub UpdateRequestsReloadTheirDataOrWaitUntilTheTimetableResumes()
         Dim strLater As String = Controller.At(300)
@@ -58,7 +51,7 @@ Public Class WindowTests
             c.Ctl(Of Button)("btnPauseOrResumeTimetable").PerformClick()
             RequestUpdate(c, 1)
             Assert.Equal("Class bell timetable is paused. Updating today's bell timetable is postponed.", c.LastStatus())
-            c.Sql("UPDATE " & If(Today.Year Mod 2 = 0, "SpecificDayEven", "SpecificDayOdd") & " SET Bell_Settings = ?1, Settings_Adopted = 0", "P2@" & strLater & "^5|")
+            c.Sql("UPDATE " & Controller.DayTable & " SET Bell_Settings = ?1, Settings_Adopted = 0", "P2@" & strLater & "^5|")
             c.Ctl(Of Button)("btnPauseOrResumeTimetable").PerformClick()
             Assert.Equal("Today's bell timetable is updated as requested", c.LastStatus())
             Assert.Contains("Next bell time: " & CDate(strLater).ToLongTimeString(), c.Status())
@@ -72,7 +65,7 @@ Public Class WindowTests
             c.Sql(CStr(drill(0)), drill.Skip(1).ToArray())
             RequestUpdate(c, 4)
             Assert.Equal("Drill data is updated as requested.", c.LastStatus())
-            Assert.True(Timer(c, "DrillSchedulingTimer").Enabled)
+            Assert.True(c.Timer("DrillSchedulingTimer").Enabled)
 
             c.Sql("UPDATE SystemInfo SET Bell_Device_Type = 1")
             RequestUpdate(c, 5)
@@ -91,18 +84,18 @@ Public Class WindowTests
             For Each blnThere In {True, False, True}
                 If blnThere Then File.Move(strFile & ".away", strFile) Else File.Move(strFile, strFile & ".away")
                 Dim intLines As Integer = c.Status().Split(vbLf).Length
-                Timer(c, "DatabaseCheckingTimer").Interval = 100
+                c.Timer("DatabaseCheckingTimer").Interval = 100
                 Dim strSeen As String = If(blnThere, "Database is accessible.", "* Warning: Database is Not accessible.")
                 Assert.True(Controller.PumpUntil(Function() c.Status().Split(vbLf).Skip(intLines).Contains(strSeen)))
             Next
-            c.Sql("UPDATE " & If(Today.Year Mod 2 = 0, "SpecificDayEven", "SpecificDayOdd") & " SET Bell_Settings = ?1, Settings_Adopted = 0", "P2@" & strLater & "^5|")
+            c.Sql("UPDATE " & Controller.DayTable & " SET Bell_Settings = ?1, Settings_Adopted = 0", "P2@" & strLater & "^5|")
             c.Sql("UPDATE SystemInfo SET Bell_Device_Type = 3, Relay_Port = '/dev/ttyUSB69'")
-            Timer(c, "CheckUpdateTimer").Interval = 100
+            c.Timer("CheckUpdateTimer").Interval = 100
             Assert.True(Controller.PumpUntil(Function() c.Status().Contains("The bell device was updated to Bell & Speaker")))
             Assert.Contains("Today's bell timetable is auto-updated.", c.Status())
             Assert.Contains("Next bell time: " & CDate(strLater).ToLongTimeString(), c.Status())
             Assert.Contains("The relay port name is changed to /dev/ttyUSB69", c.Status())
-            Assert.Equal(50000, Timer(c, "CheckUpdateTimer").Interval)
+            Assert.Equal(50000, c.Timer("CheckUpdateTimer").Interval)
         End Using
     End Sub
 
@@ -110,7 +103,7 @@ Public Class WindowTests
     Public Sub MidnightLoadsTomorrowResumesTheSchedulesThenTheLicenceCheckClosesTheController()
         Dim dtTomorrow As Date = Today.AddDays(1)
         Using c As Controller = Controller.Started(Controller.Devices(2, 2), Controller.Alarms, Controller.Users,
-                {"INSERT INTO " & If(dtTomorrow.Year Mod 2 = 0, "SpecificDayEven", "SpecificDayOdd") & " (Day_No, Bell_Settings) VALUES (?1, '')", dtTomorrow.DayOfYear, "P1@09:00:00^5|"},
+                {"INSERT INTO " & If(dtTomorrow.Year Mod 2 = 0, "SpecificDayEven", "SpecificDayOdd") & " (Day_No, Bell_Settings) VALUES (?1, ?2)", dtTomorrow.DayOfYear, "P1@09:00:00^5|"},
                 Controller.Drills(False, "1^Fire@" & Controller.At(240) & "~All Clear@" & Controller.At(270)),
                 {"INSERT INTO AlarmDrills (Drill_Date, IsBell_Alarm, Drill_Settings) VALUES (?1, 0, ?2)", dtTomorrow, "Drills|1^Fire@" & Controller.At(60) & "~All Clear@" & Controller.At(120) & "|"})
             c.Answer("teacher/chalk", "teacher/chalk")
@@ -119,7 +112,7 @@ Public Class WindowTests
             Dim dictStart As Dictionary(Of Integer, DateTime) = CType(c.Get("ID_ConnetionStartTime_dict"), Dictionary(Of Integer, DateTime))
             dictStart(7) = Now.AddSeconds(-200)
 
-            Timer(c, "MidnightOperationTimer").Interval = 1
+            c.Timer("MidnightOperationTimer").Interval = 1
             Assert.True(Controller.PumpUntil(Function() c.Form.IsDisposed))
             Assert.Equal({"The application is closing.", "Validating license failed. The application is closing."}, c.Seen)
             Dim strLog As String = c.Log()
