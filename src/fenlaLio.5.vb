@@ -439,7 +439,8 @@ Partial Public Class fenlaLio
                     CheckUpdateTimer.Stop()
                     CheckUpdateTimer.Start()
                     blnAlarmIsRunning = False
-                    blnDrillIsRunning = Not blnAllClearIsRunning
+                    blnDrillIsRunning = False
+                    blnAllClearIsRunning = False
                     ' Check if there is a pending request to update the class bell timetable or to resume the class bell time table.
                     CheckAndProcessDelayedUpdateRequest()
                 End If

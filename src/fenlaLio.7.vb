@@ -541,7 +541,7 @@ Partial Public Class fenlaLio
             StopAudioAlarm()
 
             If Not blnDrillIsAllClear Then
-               objAlarmAudioSettings = GetAudioAlarmSettingsByName(strDrillName)
+               objAlarmAudioSettings = GetAudioAlarm_AllClearSettingsByName(strDrillName)
 
                If StartAudioAlarm(objAlarmAudioSettings) Then
                   If strDrillName = "All Clear" Then

@@ -400,11 +400,12 @@ Partial Public Class fenlaLio
                         'run all-clear if it is set up
                         'verify if all clear is setup
                         If blnAllClearIsSetup Then
-                            blnAllClearIsRunning = True
                             ' StopAlarm has cleared blnAlarmIsRunning, so "All Clear" reaches
                             ' the runners unchanged. This path uses the bell/audio alarm
-                            ' runners, not StartAllClear.
+                            ' runners, not StartAllClear. Their pause clears
+                            ' blnAllClearIsRunning, so it is set once they have run.
                             If StartEmergencyAlarmOrAllClear("All Clear") Then
+                                blnAllClearIsRunning = True
                                 strMessage = "All Clear started."
 
                             Else

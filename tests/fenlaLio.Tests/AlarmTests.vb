@@ -77,6 +77,17 @@ Public Class AlarmTests
     End Sub
 
     <Fact>
+    Public Sub AnAudioDrillNamingNoAlarmIsReportedAndAllClearAndTheNextDrillFollow()
+        Using c As Controller = Controller.Started(Controller.Devices(2, 2), Controller.Alarms, Controller.Bells("P1@" & Controller.At(240) & "^5|"),
+                                                   Controller.Drills(False, "1^Tornado@" & Controller.At(2) & "~All Clear@" & Controller.At(5) & "|2^Fire@" & Controller.At(240) & "~All Clear@" & Controller.At(270)))
+            Assert.True(Controller.PumpUntil(Function() c.Output.ToString().Contains("playing " & c.Root & "\Audio Files\BellRingtone.wav")))
+            Assert.Contains("* Error: the alarm audio name is empty. The alarm is not operational.", c.Status())
+            Assert.True(c.Timer("DrillSchedulingTimer").Enabled)
+            Assert.True(c.Timer("ResumeTimetableTimer").Enabled)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PausingTheDrillScheduleCancelsTheDrillAndResumingReloadsTodaysDrills()
         Using relay As New Relay("/dev/ttyUSB83"),
               c As Controller = Controller.Started(Controller.Devices(1, 1, relay.Port), Controller.Alarms, Controller.Users,
@@ -208,6 +219,22 @@ Public Class AlarmTests
             btnClear.PerformClick()
             Assert.Equal("Do you want to run All-Clear?", c.Seen.Last())
             Assert.True(CBool(c.Get("blnAllClearIsRunning")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AfterAllClearOnTheSpeakerTheResumedTimetableRingsAndStopsItsBells()
+        Dim strNext As String = Controller.At(240)
+        Using c As Controller = Controller.Started(Controller.Devices(2, 2), Controller.Alarms, Controller.Bells("P1@" & Controller.At(10) & "^2|P2@" & strNext & "^5|"))
+            c.Answer("Yes")
+            c.Ctl(Of Button)("btnFire").PerformClick()
+            c.Answer("Yes", "Yes")
+            c.Ctl(Of Button)("btnClearAlarm").PerformClick()
+            Assert.True(Controller.PumpUntil(Function() c.Output.ToString().Contains("finished " & c.Root & "\Audio Files\BellRingtone.wav")))
+            ' The drill schedule's resume comes first and resumes the timetable too.
+            c.Timer("ResumeDrillScheduleTimer").Interval = 100
+            Assert.True(Controller.PumpUntil(Function() c.Status().Contains("Bell rington stopped.")))
+            Assert.Contains("Next bell time: " & CDate(strNext).ToLongTimeString(), c.Status())
         End Using
     End Sub
 End Class

@@ -71,4 +71,22 @@ Public Class MobileTests
             Assert.True(Controller.PumpUntil(Function() c.Status().Contains(">> Mobile Alarm Server is exited...")))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub AMobileAllClearRingsItsBellPattern()
+        Using relay As New Relay("/dev/ttyUSB72"),
+              c As Controller = Controller.Started(Controller.Devices(1, 1, relay.Port), Controller.Alarms, Controller.Users, {"UPDATE SystemInfo SET Set_Mobile_Alarm = 1"})
+            Assert.True(Controller.PumpUntil(Function() c.Status().Contains(">> Mobile Alarm Server started...")))
+            Dim strID As String = Send("Login|Teacher&chalk|0$").Split("|"c)(2).TrimEnd("$"c)
+            Send("AlarmOption|Fire Alarm|" & strID & "$")
+            Assert.True(Controller.PumpUntil(Function() relay.Commands().Contains("relay on")))
+            Assert.Equal("Reply|All Clear applied|" & strID & "$", Send("AlarmOption|All Clear|" & strID & "$"))
+            Assert.True(Controller.PumpUntil(Function() c.Status().Contains("All Clear finished.")))
+
+            ' The server stops at the next request, and leaves the port to the next test.
+            c.Sql("UPDATE SystemInfo SET Set_Mobile_Alarm = 0")
+            c.Call("UpdateSystemData")
+            Send("Login|Teacher&chalk|0$")
+        End Using
+    End Sub
 End Class
