@@ -8,7 +8,7 @@ Public Class AlarmAudioSettings
     ''' </summary>
     Dim intLoopNum As Integer = -1
     Dim strAudioFileName As String = ""
-    Dim objLog As clsMessageLog
+    Dim objLog As New clsMessageLog
 
     Public Sub New()
 

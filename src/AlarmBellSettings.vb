@@ -17,7 +17,7 @@ Public Class AlarmBellSettings
     ''' not change how many items are stepped.
     ''' </summary>
     Dim intPairNum As Integer = 0
-    Dim objLog As clsMessageLog
+    Dim objLog As New clsMessageLog
 
     Public Sub New()
 

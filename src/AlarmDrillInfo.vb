@@ -9,7 +9,7 @@ Public Class AlarmDrillInfo
     ''' Starts at -1 before the first read. Both readers advance it before checking.
     ''' </summary>
     Dim intIndex As Integer
-    Dim objLog As clsMessageLog
+    Dim objLog As New clsMessageLog
 
     Public Sub New()
         intIndex = -1

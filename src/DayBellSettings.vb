@@ -11,7 +11,7 @@ Public Class DayBellSettings
     Private intBellNum As Integer
     Private intIndex As Integer
     Private ltBells As List(Of BellStartAndDuration)
-    Private objLog As clsMessageLog
+    Private objLog As New clsMessageLog
     Sub New()
         intDayNo = -1
         strBellString = ""

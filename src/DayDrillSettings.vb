@@ -10,7 +10,7 @@ Public Class DayDrillSettings
     Private intIndex As Integer
     Private blnAllDone As Boolean
     Private ltDrills As List(Of DrillTypeNameTime)
-    Private objLog As clsMessageLog
+    Private objLog As New clsMessageLog
     Sub New()
         blnIsBellMode = True
         strDrillString = ""

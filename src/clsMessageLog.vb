@@ -1,11 +1,11 @@
 Imports System.IO
 
 ''' <summary>
-''' Writes timestamped lines to monthly log files under the root's Log Files folder. File names
-''' are Shared, so they follow the last instance that set them.
+''' Writes timestamped lines to monthly log files under the root's Log Files folder. The root and
+''' file names are Shared, so they follow the last instance that set them.
 ''' </summary>
 Public Class clsMessageLog
-    Private str_iBellRootPath As String
+    Private Shared str_iBellRootPath As String
     Private Shared strControllerLogFile As String
     Private Shared strAlarmLogFile As String
     Private Shared strSchedulerLogFile As String
@@ -173,11 +173,11 @@ Public Class clsMessageLog
                     ' every file in the folder is checked.
                     dtmFileCreated = File.GetCreationTime(strFile)
                     If dtmFileCreated.Year < dtDate.Year Then
-                        ' For a file from an earlier year this reduces to dtDate's month being
-                        ' later than the creation month. Example: created in month 5 and
-                        ' dtDate in month 6 of the next year gives 12 - 5 + 6 = 13 > 12, so
-                        ' the file is deleted. dtDate in month 5 gives 12, so it is kept.
-                        If 12 - dtmFileCreated.Month + dtDate.Month > 12 Then
+                        ' The age in months counts the years between. Example: created in
+                        ' month 5 and dtDate in month 6 of the next year gives 12 * 1 - 5 + 6
+                        ' = 13 > 12, so the file is deleted. dtDate in month 5 gives 12, so it
+                        ' is kept.
+                        If 12 * (dtDate.Year - dtmFileCreated.Year) - dtmFileCreated.Month + dtDate.Month > 12 Then
                             My.Computer.FileSystem.DeleteFile(strFile)
                         End If
                     Else

@@ -573,8 +573,7 @@ Partial Public Class fenlaLio
 
     ''' <summary>
     ''' Pausing by hand needs a login only when no alarm, drill or all-clear is running. During one,
-    ''' it pauses at once with the reason appended. Unlike the automatic pause, the relay is not
-    ''' turned off here.
+    ''' it pauses at once with the reason appended. A bell ringing at that moment is ended here.
     ''' </summary>
     Private Sub btnPauseOrResumeTimetable_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPauseOrResumeTimetable.Click
         Dim strTypeMSG As String = ""
@@ -595,7 +594,7 @@ Partial Public Class fenlaLio
                 ElseIf blnDrillIsRunning Then
                     strTypeMSG = strTypeMSG & " for running an alarm drill."
                 End If
-                BellRingDurationTimer.Stop()
+                If BellRingDurationTimer.Enabled Then BellRingDurationTimer_Tick(Nothing, Nothing)
                 BellSchedulingTimer.Stop()
                 blnBellTimetableIsPaused = True
                 btnPauseOrResumeTimetable.Text = "Resume Bell Timetable"

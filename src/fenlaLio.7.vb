@@ -6,8 +6,8 @@ Partial Public Class fenlaLio
    Private Sub CheckUpdateTimer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckUpdateTimer.Tick
       Static blnAlarmIsRunningInfoShown As Boolean = False
       Try
-         ' Stopped at entry. From 23:58:58 onward the method returns before restarting it, so the
-         ' 2-minute interval applies only when the timer is started again elsewhere.
+         ' Stopped at entry. From 23:58:58 onward it waits 2 minutes, over midnight, before the
+         ' next check.
          CheckUpdateTimer.Stop()
 
          txtboxDate.Text = Today.ToString("D")
@@ -18,6 +18,7 @@ Partial Public Class fenlaLio
          Dim dtStartUpdateClock As DateTime = CDate(CStr(Today) & " 11:58:58 PM")
          If Now >= dtStartUpdateClock Then
             CheckUpdateTimer.Interval = 2 * 60 * 1000
+            CheckUpdateTimer.Start()
             Return
          End If
 

@@ -33,6 +33,16 @@ Public Class DataTests
     End Sub
 
     <Fact>
+    Public Sub AMalformedBellIsLoggedAndTheGoodOnesStillRing()
+        Using c As Controller = Controller.Started(Controller.Devices(2, 2), Controller.Bells("P1@" & Controller.At(3) & "^2|P2@junk|"))
+            Assert.True(Controller.PumpUntil(Function() c.Output.ToString().Contains("playing " & c.Root & "\Audio Files\BellRingtone.wav")))
+            Assert.Empty(c.Seen)
+            Assert.True(CBool(c.Get("blnDatabaseIsAccessible")))
+            Assert.Contains("DayBellSettings::ProcessBellStrings() Exception: ", c.Log())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AlarmNamesAreListedByDeviceTypeAndTheirRowsMarkedAdopted()
         Using c As Controller = Controller.Started(Controller.Devices(2, 1),
                 {"INSERT INTO Alarm (Alarm_Name, IsBell_Alarm, Alarm_Pattern) VALUES ('Fire', 1, '3+1|#2'), ('Lockdown', 1, '1+1|#3'), ('All Clear', 1, '5+0|#1'), ('Earthquake', 1, '2+2|#1')"},

@@ -41,6 +41,19 @@ Public Class RelayTests
     End Sub
 
     <Fact>
+    Public Sub PausingTheTimetableWhileABellRingsEndsTheRing()
+        Using relay As New Relay("/dev/ttyUSB95"), c As Controller = Controller.Started(Controller.Devices(3, 1, relay.Port), Controller.Users,
+                Controller.Bells("P1@" & Controller.At(3) & "^8|P2@" & Controller.At(240) & "^5|"))
+            Assert.True(Controller.PumpUntil(Function() relay.Commands().Contains("relay on")))
+            c.Answer("teacher/chalk")
+            c.Ctl(Of Button)("btnPauseOrResumeTimetable").PerformClick()
+            Assert.Contains("* The bell timetable is paused by teacher", c.Status())
+            Assert.True(Controller.PumpUntil(Function() relay.Commands().Contains("relay off"), 2000))
+            Assert.Contains("stopped " & c.Root & "\Audio Files\BellRingtone.wav", c.Output.ToString())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub UnpluggingAndPluggingTheRelayIsReportedAndShown()
         Using relay As New Relay("/dev/ttyUSB93", blnPlugIn:=False),
               c As Controller = Controller.Started(Controller.Devices(1, 1, relay.Port), {"INSERT INTO Alarm (Alarm_Name, IsBell_Alarm, Alarm_Pattern) VALUES ('Fire', 1, '3+1|#2')"})

@@ -125,6 +125,42 @@ Public Class WindowTests
     End Sub
 
     <Fact>
+    Public Sub FromTwoSecondsBefore2359TheUpdateCheckWaitsTwoMinutesAndGoesOn()
+        ' Local time in this process alone is moved to 23:59 by a time zone of its own, whose
+        ' offset is whole minutes: early in a minute, to be done before the midnight operation.
+        Dim dtUtc As Date = Date.UtcNow
+        Do While dtUtc.Second >= 40
+            Threading.Thread.Sleep(1000)
+            dtUtc = Date.UtcNow
+        Loop
+        Dim intOffset As Integer = (23 * 60 + 59 - dtUtc.Hour * 60 - dtUtc.Minute) * 60
+        If intOffset > 43200 Then intOffset -= 86400
+        Dim strZone As String = Path.GetTempFileName()
+        Using writer As New BinaryWriter(File.Create(strZone))
+            writer.Write(Text.Encoding.ASCII.GetBytes("TZif"))
+            writer.Write(New Byte(15) {})
+            For Each intValue In {0, 0, 0, 0, 1, 4, intOffset}
+                writer.Write(Net.IPAddress.HostToNetworkOrder(intValue))
+            Next
+            writer.Write(New Byte() {0, 0, 84, 83, 84, 0})
+        End Using
+        Dim strTZ As String = Environment.GetEnvironmentVariable("TZ")
+        Environment.SetEnvironmentVariable("TZ", strZone)
+        TimeZoneInfo.ClearCachedData()
+        Try
+            Using c As Controller = Controller.Started(Controller.Devices(2, 2))
+                c.Timer("CheckUpdateTimer").Interval = 1
+                Assert.True(Controller.PumpUntil(Function() c.Timer("CheckUpdateTimer").Interval = 2 * 60 * 1000))
+                Assert.True(c.Timer("CheckUpdateTimer").Enabled)
+            End Using
+        Finally
+            Environment.SetEnvironmentVariable("TZ", strTZ)
+            TimeZoneInfo.ClearCachedData()
+            File.Delete(strZone)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub HideLeavesTheTrayIconWhoseDoubleClickRestoresTheWindow()
         Using c As New Controller()
             c.Ctl(Of Button)("btnHide").PerformClick()
@@ -158,15 +194,16 @@ Public Class WindowTests
             objLog.TraceLog("Fire alarm applied", "Alarm Log")
             Assert.StartsWith("Fire alarm applied - ", File.ReadAllText(Path.Combine(strRoot, "Log Files", "Alarm Log", "AlarmLog" & strMonth)))
 
-            Dim strOld As String = Path.Combine(strRoot, "Log Files", "Alarm Log", "AlarmLog-1-2000.txt")
+            ' Two years old, in this very month: only the years between make it old.
+            Dim strOld As String = Path.Combine(strRoot, "Log Files", "Alarm Log", "AlarmLog-old.txt")
             File.WriteAllText(strOld, "")
-            File.SetLastWriteTime(strOld, New Date(Today.Year - 2, 1, 1))
-            Dim strLastMonth As String = Path.Combine(strRoot, "Log Files", "Alarm Log", "AlarmLog-last.txt")
-            File.WriteAllText(strLastMonth, "")
-            File.SetLastWriteTime(strLastMonth, Today.AddMonths(-1))
+            File.SetLastWriteTime(strOld, Today.AddMonths(-24))
+            Dim strYearAgo As String = Path.Combine(strRoot, "Log Files", "Alarm Log", "AlarmLog-year.txt")
+            File.WriteAllText(strYearAgo, "")
+            File.SetLastWriteTime(strYearAgo, Today.AddMonths(-12))
             objLog.ManageSystemLogfiles(Today)
             Assert.False(File.Exists(strOld))
-            Assert.True(File.Exists(strLastMonth))
+            Assert.True(File.Exists(strYearAgo))
             Assert.True(File.Exists(Path.Combine(strRoot, "Log Files", "Alarm Log", "AlarmLog" & strMonth)))
         Finally
             Directory.Delete(strRoot, True)
