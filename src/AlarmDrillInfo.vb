@@ -49,7 +49,7 @@ Public Class AlarmDrillInfo
                 IsDateExist = True
 
                 ' Get the Name and Time
-                objDrillNameTimePair = ltDrillData.GetCurrent(intIndex)
+                objDrillNameTimePair = If(intIndex = 0, ltDrillData.GetFirst(), ltDrillData.GetNext())
             Else
                 ' At the end the index is stepped back, not reset, so later reads keep returning
                 ' Nothing rather than wrapping round.
@@ -68,7 +68,7 @@ Public Class AlarmDrillInfo
             ' validate the index value
             If (intIndex <= (intNameTimePairNum - 1)) Then
                 ' Get the Name and Time
-                Return ltDrillData.GetCurrent(intIndex)
+                Return If(intIndex = 0, ltDrillData.GetFirst(), ltDrillData.GetNext())
             Else
                 intIndex -= 1
                 Return Nothing
@@ -109,6 +109,7 @@ Public Class AlarmDrillInfo
                     End If
 
                     Dim arrNameTime() As String = Split(arrPairs(1), "@")
+                    ltDrillData.InsertNode(New DrillTypeNameTime(arrNameTime(0), CDate(arrNameTime(1))))
 
                 Next
                 ' The pair count comes from the list, so it can differ from the drill count.

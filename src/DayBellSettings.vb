@@ -31,6 +31,7 @@ Public Class DayBellSettings
         intDayNo = DayNo
         strBellString = BellString
         blnBellAdopted = BellAdopted
+        ltBells = New List(Of BellStartAndDuration)
         If blnBellAdopted = False Then
             ProcessBellStrings(strBellString)
         End If

@@ -87,7 +87,7 @@ Public Class DayDrillSettings
 
     Public ReadOnly Property CurrentDrill() As DrillTypeNameTime
         Get
-            If intIndex <= (intDrillNum - 1) Then
+            If intIndex >= 0 And intIndex <= (intDrillNum - 1) Then
                 Return ltDrills(intIndex)
             End If
         End Get

@@ -80,6 +80,7 @@ Public Class clsLinkedList
             LastNode.NextNode = CurrentNode
             CurrentNode.PreviousNode = LastNode
             LastNode = CurrentNode
+            intPosition = CurrentNode.intIndex
         End If
     End Sub
 

@@ -3,13 +3,13 @@ Imports iBell_Plus_Lib
 Imports System.Data.SqlClient
 Imports System.Data.OleDb
 ''' <summary>
-''' Holds the database location and the settings row read from it. The folder path, connection
-''' string, root path, log and settings are Shared, so every instance sees the values set by the
-''' last constructor that took a root path.
+''' Holds the database location and the settings row read from it. The paths, connection
+''' string, log and settings are Shared, so every instance sees the values set by the last
+''' constructor that took a root path.
 ''' </summary>
 Public Class clsSystemInfo
-    Dim strAccdbPath As String
-    Dim strMdbPath As String
+    Shared strAccdbPath As String
+    Shared strMdbPath As String
     Shared str_iBellDB_FolderPath As String
     Shared str_iBellDB_ConnectionString As String
     Shared str_iBellRootPath As String

@@ -153,6 +153,7 @@ Public Class fclsLoginControllerPlus
                 If intLoginCounter >= gcintMaxLoginAttempts Then
                     DialogResult = Windows.Forms.DialogResult.Abort
                     Me.Close()
+                    Return
                 Else
                     MsgBox("This operation needs administrator to sign up.")
                     Return

@@ -496,6 +496,8 @@ Partial Public Class fenlaLio
 
 
                 reader.Close()
+            Else
+                Return Nothing 'no such user
             End If
 
             dbconn.Close()

@@ -259,9 +259,8 @@ Partial Public Class fenlaLio
             ProcessMobileAlarmSetting(blnIsMobileAlarmSet) 'when the mobile alarm mode is set, work starts either alarm audio OR text message if the other one(s) is missing.
 
         Catch ex As Exception
-            ' Exceptions here are only traced. The form is not closed, so startup can stop partway
-            ' with later steps skipped.
-            objLog.TraceLog("BellController_Load() Exception: " & ex.Message, "Controller Plus Log")
+            ' A start that fails partway is shown, logged and closes the controller.
+            TerminateBeforeOpen("BellController_Load() Exception: " & ex.Message)
         End Try
     End Sub
 

@@ -396,7 +396,7 @@ Partial Public Class fenlaLio
             ' ignored.
             If blnDrillIsRunning = False Then Exit Sub
 
-            Dim strCurrentDrill As String = objDayDrillSettings.CurrentDrill.Name
+            Dim strCurrentDrill As String = objDayDrillSettings.CurrentDrill?.Name
 
             ' e.newState:  1 - Stopped,  2 - Paused,  3 - Playing
             If e.newState = 1 Then           ' Stop playing

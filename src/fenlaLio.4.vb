@@ -38,6 +38,7 @@ Partial Public Class fenlaLio
             ' found accessible. An inaccessible database at start-up adds no message here.
             Static blnPreviousDatabaseStatus As Boolean = False
             Static intPreviousAlarmDevice As Integer = -1
+            Static blnPreviousAlarmRelayStatus As Boolean = False
             Static intPreviousTrafficLightIndex As Integer = -1
             Static blnPreviousRelayConnectionStatus As Boolean = False
             Static blnPreviousAudioFileAccessible As Boolean = False
@@ -168,6 +169,10 @@ Partial Public Class fenlaLio
                 blnPreviousDatabaseStatus = blnDatabaseIsAccessible
                 If blnDatabaseIsAccessible Then
                     strDatabaseStatusMessage = "Database is accessible."
+                    ' The light lowered for the database goes back up when the bell devices work.
+                    If intNewTrafficLightIndex = 2 And (intBellDeviceType <> 3 Or (blnRelayIsConnected And CheckRingtonAudioFile())) Then
+                        intNewTrafficLightIndex = 3
+                    End If
 
                 Else
                     'For database conectivity problem, the bell device is partially operational: yellow light
@@ -213,8 +218,9 @@ Partial Public Class fenlaLio
 
             '////////////////////////////////////////////////////////////////////////////////////////////////////////////
             'Check and handle the bell and speaker (electric and audio) alarm options 
-            If intPreviousAlarmDevice <> intAlarmDeviceType Then
+            If intPreviousAlarmDevice <> intAlarmDeviceType Or (intAlarmDeviceType <> 2 And blnPreviousAlarmRelayStatus <> blnRelayIsConnected) Then
                 intPreviousAlarmDevice = intAlarmDeviceType
+                blnPreviousAlarmRelayStatus = blnRelayIsConnected
                 lblAlarmWarning.Text = ""
                 lblAlarmWarning.ForeColor = Color.Crimson
 
@@ -719,7 +725,11 @@ Partial Public Class fenlaLio
             'This will be the work-around for the time being.
             'Put it before the operation to update the drill schedule for resuming the paused drill
 
-            If blnAlarmIsRunning Then Return
+            If blnAlarmIsRunning Then
+                ' Tried again each second until the alarm ends.
+                MidnightOperationTimer.Interval = 1000
+                Return
+            End If
 
 
             '////////////////////////////////////////////////////

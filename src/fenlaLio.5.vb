@@ -282,6 +282,7 @@ Partial Public Class fenlaLio
                 If intBellDeviceType <> 1 Then
                     AxWindowsMediaPlayer.Ctlcontrols.stop()
                     AxWindowsMediaPlayer.close()
+                    If intBellDeviceType = 3 Then TurnOffBellDevice()
                 Else
                     TurnOffBellDevice()
                 End If

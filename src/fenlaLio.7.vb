@@ -521,8 +521,8 @@ Partial Public Class fenlaLio
                   objAlarmBellSettings = New AlarmBellSettings(objAlarmBellNamePattern.Name, objAlarmBellNamePattern.Pattern)
                Else
                   logControllerMessageAndAddToStatusBox("* The alarm drill: " & strDrillName & " is not set up.") 'should not happen
-                  ' Returning here skips the rescheduling at the end of this method, so
-                  ' DrillSchedulingTimer stays stopped for the rest of the day.
+                  ' The next drill is still scheduled.
+                  GetNextDrillAndRestartSchedulingTimer()
                   Return
                End If
 
@@ -696,8 +696,9 @@ Partial Public Class fenlaLio
             objAlarmBellSettings = New AlarmBellSettings(objAlarmBellNamePattern.Name, objAlarmBellNamePattern.Pattern)
 
          ElseIf intAlarmDeviceType = ScreeningSettings.ControllerType.ePfMiniAudioAndBell Then
+            ' With no pattern the bell rings on until the alarm is stopped.
             TurnOnBellDevice()
-            RunBellAlarm = True
+            Return True
          Else
             logControllerMessageAndAddToStatusBox("* Error: The alarm: " & strAlarmName & " is not set up.")  'should not happen
             Exit Function

@@ -385,9 +385,9 @@ Partial Public Class fenlaLio
                                 logControllerMessageAndAddToStatusBox(strMessage)
                                 objLog.TraceLog(strMessage, "Alarm Log")
                                 blnIsMobileAlarmUser = False
-                                ' A plain mobile stop leaves here without scheduling the
-                                ' automatic resume at the end. The timetable and drill
-                                ' schedule stay paused.
+                                ' A plain mobile stop resumes the timetable and drill schedule
+                                ' at once, as StopAlarmByMobileUser does.
+                                AutoResumeDrillScheduleAndBellTimetableInGivenInterval(2)
                                 Exit Sub
                             End If
                         ElseIf blnDrillIsRunning Then

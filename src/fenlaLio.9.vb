@@ -173,6 +173,8 @@ Partial Public Class fenlaLio
 
                         If intAlarmDeviceType = 1 Then
                             ltAlarmNames = ltBellAlarmNames
+                        ElseIf intAlarmDeviceType = 3 Then
+                            ltAlarmNames = ltAudioAlarmNames.Union(ltBellAlarmNames).ToList()
                         Else
                             ltAlarmNames = ltAudioAlarmNames
                         End If
@@ -557,6 +559,8 @@ Partial Public Class fenlaLio
 
                 ' Get a stream object for reading and writing from client object
                 ntwkStream = objClient.GetStream
+                ' A client that sends nothing is given up after 5 seconds, so others are served.
+                ntwkStream.ReadTimeout = 5000
 
                 If ntwkStream.CanRead Then
                     ' Read the stream into a byte.

@@ -88,6 +88,18 @@ Public Class AlarmTests
     End Sub
 
     <Fact>
+    Public Sub ABellDrillNamingNoAlarmIsReportedAndAllClearAndTheTimetableFollow()
+        Using c As Controller = Controller.Started(Controller.Devices(1, 1), Controller.Alarms, Controller.Bells("P1@" & Controller.At(240) & "^5|"),
+                                                   Controller.Drills(True, "1^Tornado@" & Controller.At(2) & "~All Clear@" & Controller.At(5)))
+            Assert.True(Controller.PumpUntil(Function() c.Status().Contains("* The alarm drill: Tornado is not set up.")))
+            Assert.True(c.Timer("DrillSchedulingTimer").Enabled)
+            For Each strStep In {"All Clear finished.", "Class bell timetable is resumed."}
+                Assert.True(Controller.PumpUntil(Function() c.Status().Contains(strStep)))
+            Next
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PausingTheDrillScheduleCancelsTheDrillAndResumingReloadsTodaysDrills()
         Using relay As New Relay("/dev/ttyUSB83"),
               c As Controller = Controller.Started(Controller.Devices(1, 1, relay.Port), Controller.Alarms, Controller.Users,
@@ -181,6 +193,11 @@ Public Class AlarmTests
             c.Ctl(Of Button)("btnStartAlarm").PerformClick()
             Assert.Equal(3, c.Output.ToString().Split({"playing " & strAudio & "Fire-Alarm.wav"}, StringSplitOptions.None).Length)
             Assert.True(Controller.PumpUntil(Function() Rings(relay) > intRings))
+            ' Evacuate has no bell pattern: the bell rings on until the alarm is stopped.
+            Dim intSeen As Integer = relay.Commands().Count
+            Controller.Pump(3000)
+            Assert.DoesNotContain("relay off", relay.Commands().Skip(intSeen))
+            Assert.DoesNotContain("* Error: The alarm: Evacuate is not set up.", c.Status())
         End Using
     End Sub
 

@@ -62,6 +62,11 @@ Public Class DataTests
             Assert.Equal("X Lockdown", c.Ctl(Of Button)("btnLockdown").Text)
             Assert.False(c.Ctl(Of Button)("btnLockdown").Enabled)
             Assert.Equal(2L, c.Sql("SELECT COUNT(*) FROM Alarm WHERE IsBell_Alarm = 0 AND Settings_Adopted = 1"))
+
+            ' Bell and speaker list the alarms of both.
+            c.Set("intAlarmDeviceType", 3)
+            Assert.True(CBool(c.Call("LoadAlarmDataByDeviceTypeAndSetNameList", True)))
+            Assert.Equal({"Earthquake", "Evacuate"}, lstNames.Items.Cast(Of String))
         End Using
     End Sub
 End Class

@@ -17,6 +17,8 @@ Public Class LoginTests
             Assert.Equal(DialogResult.OK, dialog.ShowDialog())
             Assert.Equal("teacher", dialog.Username)
             Assert.Equal({"Invalid username or password."}, c.Seen)
+            ' Another instance finds the database where the first one was told it is.
+            Assert.True(New clsSystemInfo().CheckDatabase())
         End Using
     End Sub
 
@@ -40,6 +42,12 @@ Public Class LoginTests
             c.Answer("teacher/chalk", "Administrator/key")
             Assert.Equal(DialogResult.OK, dialog.ShowDialog())
             Assert.Equal({"This operation needs administrator to sign up."}, c.Seen)
+        End Using
+        ' The fifth try, with the right password, still ends the dialog without OK.
+        Using c As Controller = Started(), dialog As New fclsLoginControllerPlus(True, True)
+            c.Answer("teacher/chalk", "teacher/chalk", "teacher/chalk", "teacher/chalk", "teacher/chalk")
+            Assert.Equal(DialogResult.Abort, dialog.ShowDialog())
+            Assert.Equal(4, c.Seen.Count)
         End Using
     End Sub
 End Class

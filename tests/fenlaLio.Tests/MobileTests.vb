@@ -36,6 +36,10 @@ Public Class MobileTests
             Assert.Equal("Yes", c.Ctl(Of TextBox)("txtboxMobileAlarmNote").Text)
             Assert.True(Controller.PumpUntil(Function() c.Status().Contains(">> Mobile Alarm Server started...")))
 
+            ' A device that connects and sends nothing holds up no other.
+            Using silent As New TcpClient("127.0.0.1", 1954)
+                Assert.Matches("^Reply\|Verified\|\d+\$$", Send("Login|Guard&gate|0$"))
+            End Using
             Dim strReply As String = Send("Login|Guard&gate|0$")
             Assert.Matches("^Reply\|Verified\|\d+\$$", strReply)
             Dim strID As String = strReply.Split("|"c)(2).TrimEnd("$"c)
@@ -51,6 +55,7 @@ Public Class MobileTests
             Assert.Matches("^Reply\|You have no permission to run alarm.\|\d+\$$", strPupil)
             Dim strWrong As String = Send("Login|Guard&wall|0$")
             Assert.Matches("^Reply\|Incorrect username or password.\|\d+\$$", strWrong)
+            Assert.Matches("^Reply\|Incorrect username or password.\|\d+\$$", Send("Login|Nobody&gate|0$"))
             Assert.Equal("Info|Unauthorised connection.|0$", Send("AlarmOption|Fire Alarm|" & strWrong.Split("|"c)(2)))
 
             ' A logged-out session, then an expired one.

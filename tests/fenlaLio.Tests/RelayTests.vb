@@ -41,6 +41,16 @@ Public Class RelayTests
     End Sub
 
     <Fact>
+    Public Sub ABellOfNoDurationEndsTheRingBeforeIt()
+        Using relay As New Relay("/dev/ttyUSB96"), c As Controller = Controller.Started(Controller.Devices(3, 1, relay.Port),
+                Controller.Bells("P1@" & Controller.At(3) & "^30|P2@" & Controller.At(5) & "^0|P3@" & Controller.At(240) & "^5|"))
+            Assert.True(Controller.PumpUntil(Function() relay.Commands().Contains("relay on")))
+            Assert.True(Controller.PumpUntil(Function() relay.Commands().Contains("relay off"), 5000))
+            Assert.Contains("stopped " & c.Root & "\Audio Files\BellRingtone.wav", c.Output.ToString())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PausingTheTimetableWhileABellRingsEndsTheRing()
         Using relay As New Relay("/dev/ttyUSB95"), c As Controller = Controller.Started(Controller.Devices(3, 1, relay.Port), Controller.Users,
                 Controller.Bells("P1@" & Controller.At(3) & "^8|P2@" & Controller.At(240) & "^5|"))
@@ -78,6 +88,7 @@ Public Class RelayTests
             tmrRelay.Interval = 100
             Assert.True(Controller.PumpUntil(Function() Not btn.Enabled))
             Assert.EndsWith("* USB relay is Not connnected." & vbLf & "---------------------------------------------------------------------------------", c.Status())
+            Assert.Equal("Bell Alarm Fault", c.Ctl(Of Label)("lblAlarmWarning").Text)
             Assert.Equal(Color.FromArgb(255, 0, 0), c.Light())
             Assert.Equal(10000, tmrRelay.Interval)
         End Using

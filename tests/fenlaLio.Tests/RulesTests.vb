@@ -28,6 +28,7 @@ Public Class RulesTests
         Dim objDrills As New DayDrillSettings(True, "Day|1^Fire@08:00:00~All Clear@08:05:00|2^Lockdown@10:00:00~All Clear (no signal)@10:02:00|")
         Assert.Equal(4, objDrills.DrillNum)
         Assert.Equal(-1, objDrills.IsBellMode)
+        Assert.Null(objDrills.CurrentDrill)
         Dim items = objDrills.GetDrillList.Select(Function(d) d.Name & "@" & d.Time.ToString("HH:mm") & "=" & d.IsAlarm)
         Assert.Equal({"Fire@08:00=True", "All Clear@08:05=False", "Lockdown@10:00=True", "All Clear (no signal)@10:02=False"}, items)
         For i As Integer = 1 To 4
@@ -36,8 +37,39 @@ Public Class RulesTests
         Assert.False(objDrills.AllDone)
         Assert.Null(objDrills.NextDrill)
         Assert.True(objDrills.AllDone)
+        Assert.Null(objDrills.CurrentDrill)
         Assert.Equal("Fire", objDrills.NextDrill.Name)
         Assert.Equal(0, New DayDrillSettings(False, "").DrillNum)
+        ' A drill with a bad time is logged and leaves no drills.
+        Using c As New Controller()
+            Assert.Equal(0, New DayDrillSettings(True, "Day|1^Fire@junk~All Clear@08:05:00|").DrillNum)
+            Assert.Contains("DayDrillSettings::ExtractDrillPairs() Exception: ", c.Log())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AlarmDrillInfoReadsItsNameTimePairsInTurn()
+        Dim objInfo As New AlarmDrillInfo("1^Fire@08:00:00|2^All Clear@08:05:00|")
+        Assert.Equal(2, objInfo.NameTimePairNum)
+        Assert.Equal("Fire", objInfo.NextDrillNameTimePair.Name)
+        Dim objAllClear As DrillTypeNameTime = objInfo.GetRecentDrillNameTimePair
+        Assert.Equal("All Clear@08:05", objAllClear.Name & "@" & objAllClear.Time.ToString("HH:mm"))
+        Assert.Null(objInfo.NextDrillNameTimePair)
+
+        ' The list under it: removing the node just added leaves the one before it current.
+        Dim ltList As New clsLinkedList
+        ltList.InsertNode("a")
+        ltList.InsertNode("b")
+        ltList.RemoveCurrentNode()
+        Assert.Equal(1, ltList.Count())
+        Assert.Equal("a", ltList.GetCurrent())
+    End Sub
+
+    <Fact>
+    Public Sub AnAdoptedDaysBellStringCanBeCleared()
+        Dim objBells As New DayBellSettings(12, "A@08:00:00^5|", True)
+        objBells.BellString = ""
+        Assert.Equal(0, objBells.NumOfBells)
     End Sub
 
     <Fact>

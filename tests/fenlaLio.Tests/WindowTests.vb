@@ -87,6 +87,7 @@ Public Class WindowTests
                 c.Timer("DatabaseCheckingTimer").Interval = 100
                 Dim strSeen As String = If(blnThere, "Database is accessible.", "* Warning: Database is Not accessible.")
                 Assert.True(Controller.PumpUntil(Function() c.Status().Split(vbLf).Skip(intLines).Contains(strSeen)))
+                Assert.Equal(If(blnThere, System.Drawing.Color.FromArgb(0, 160, 0), System.Drawing.Color.FromArgb(255, 255, 0)), c.Light())
             Next
             c.Sql("UPDATE " & Controller.DayTable & " SET Bell_Settings = ?1, Settings_Adopted = 0", "P2@" & strLater & "^5|")
             c.Sql("UPDATE SystemInfo SET Bell_Device_Type = 3, Relay_Port = '/dev/ttyUSB69'")
@@ -121,6 +122,19 @@ Public Class WindowTests
             Assert.Contains("The bell timetable on " & dtTomorrow.ToShortDateString() & " is loaded.", strLog)
             Assert.Contains("The drill schedule on " & dtTomorrow.ToShortDateString() & " is loaded.", strLog)
             Assert.Empty(dictStart)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnAlarmRunningAtMidnightPutsTheMidnightOperationOffBySeconds()
+        Using c As Controller = Controller.Started(Controller.Devices(2, 2))
+            c.Set("blnAlarmIsRunning", True)
+            c.Call("MidnightOperationTimer_Tick", Nothing, EventArgs.Empty)
+            Assert.Equal(1000, c.Timer("MidnightOperationTimer").Interval)
+            Assert.True(c.Timer("MidnightOperationTimer").Enabled)
+            Assert.DoesNotContain("is loaded.", c.Log())
+            ' The licence check, which the stand-in refuses, still closes the controller.
+            Assert.True(Controller.PumpUntil(Function() c.Form.IsDisposed))
         End Using
     End Sub
 
