@@ -122,6 +122,7 @@ Public Class AlarmBellSettings
             ' name.
             If (rwRow("IsBell_Alarm")) Then
                 strAlarmOrAllClearName = rwRow("Alarm_Name")
+                strAlarmPattern = rwRow("Alarm_Pattern")
 
                 ' Uses the same "pairs|#loops" format as the pattern string.
                 Dim arrItem() As String = Split(rwRow("Alarm_Pattern"), "#")

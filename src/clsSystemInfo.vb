@@ -38,7 +38,7 @@ Public Class clsSystemInfo
     End Sub
 
     Public Function CheckDatabase() As Boolean
-        Static blnPrevRtsn As Boolean = False ' Added on 14-11-2013 to cure the repeating database error
+        Static blnPrevRtsn As Boolean = True ' Added on 14-11-2013 to cure the repeating database error
         Dim blnRtsn As Boolean = False
         Try
             blnRtsn = Directory.Exists(str_iBellDB_FolderPath)
@@ -71,6 +71,7 @@ Public Class clsSystemInfo
         End Try
         ' The connection string is set only on success. Failure paths leave the previous value
         ' in place.
+        If blnRtsn Then blnPrevRtsn = True
         Return blnRtsn
     End Function
 
@@ -142,6 +143,7 @@ Public Class clsSystemInfo
                 objDataReader.Close()
                 objConnection.Close()
             Catch ex As Exception
+                objConnection.Close()
                 objMessage.ModelessDisplayAndLog(" RetrieveSystemData() Exception: " & ex.Message, "Controller Plus Log")
                 Return False
             End Try

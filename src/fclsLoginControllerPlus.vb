@@ -94,6 +94,8 @@ Public Class fclsLoginControllerPlus
             objLog.ModelessDisplayAndLog( _
                 "GetUserInfobyUsername() Exception: " & exp.Message, _
                 "Controller Plus Log")
+        Finally
+            clnDbConn.Close()
         End Try
         Return objUser
     End Function

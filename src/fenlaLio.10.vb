@@ -236,9 +236,9 @@ Partial Public Class fenlaLio
 
         If ID_Socket_dict.ContainsKey(intCnnID) Then
             ID_Socket_dict.Remove(intCnnID)
+            'Log the user connection into ID_Socket_dict
+            ID_Socket_dict(intCnnID) = dsData.ClientSocket
         End If
-        'Log the user connection into ID_Socket_dict
-        ID_Socket_dict(intCnnID) = dsData.ClientSocket
 
 
         'Log out of service if the user data has been erased from the dictionary
@@ -363,7 +363,7 @@ Partial Public Class fenlaLio
         strUsername = strUsernm.Trim
 
         If strUsername.Length >= 2 Then
-            strUsername.ToLower()
+            strUsername = strUsername.ToLower()
             Try
                 Dim objUser As New User
 
@@ -511,6 +511,8 @@ Partial Public Class fenlaLio
         Catch ex As Exception
             logAlarmMessageAndAddToStatusBox("* GetUserInfobyUsername() Exception: " & ex.Message)
             Return Nothing
+        Finally
+            dbconn.Close()
         End Try
 
         Return objUser
@@ -682,9 +684,8 @@ Partial Public Class fenlaLio
     ''' <remarks></remarks>
     Public Sub CloseClientSocketsAndClearAllDictionaries()
 
-        For Each item As Generic.KeyValuePair(Of Integer, DateTime) In ID_ConnetionStartTime_dict
-            Dim intCnnID As Integer = item.Key
-            ID_Socket_dict(intCnnID).Close()
+        For Each item As Generic.KeyValuePair(Of Integer, TcpClient) In ID_Socket_dict
+            item.Value.Close()
         Next
         ID_Socket_dict.Clear()
         ID_Username_dict.Clear()

@@ -409,6 +409,7 @@ Partial Public Class fenlaLio
 
 
             Catch ex03 As Exception
+                dbConnection.Close()
                 blnDatabaseIsAccessible = False
                 objLog.ModelessDisplayAndLog("LoadDayBellTimetable() Exception on opening " & strDefaultDayNameForDatabase & " datatable: " & ex03.Message, "Controller Plus Log")
                 Return False 'end this function at here
@@ -416,6 +417,7 @@ Partial Public Class fenlaLio
 
 
             'change adopted = true in the database after retrieving the data.
+            If Not blnBellIsLoaded Then Return False 'no row for the day
             dbCommand = New OleDbCommand
             dbCommand.Connection = dbConnection
 

@@ -285,6 +285,7 @@ Partial Public Class fenlaLio
          Catch exOleDb As Exception
             ' A failed open or read marks the database as inaccessible. Exit Function returns
             ' False.
+            dbConPlus.Close()
             blnDatabaseIsAccessible = False
 
             lstboxStatus.Items.Add("* Error: loading alarm drill schedule failed.")
@@ -338,6 +339,7 @@ Partial Public Class fenlaLio
             dbConPlus.Close()
 
          Catch ex2 As Exception
+            dbConPlus.Close()
             logControllerMessageAndAddToStatusBox("* LoadDayDrillScheduleAndSetupTimer() Exception 2: " & ex2.Message)
             Return False
          End Try

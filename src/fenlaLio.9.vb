@@ -241,6 +241,7 @@ Partial Public Class fenlaLio
                 End If
 
             Catch ex As Exception
+                objConnection.Close()
                 blnDatabaseIsAccessible = False
                 logControllerMessageAndAddToStatusBox("LoadAlarmDataByDeviceTypeAndSetNameList() Exception: " & ex.Message)
                 Return False
@@ -251,7 +252,7 @@ Partial Public Class fenlaLio
             Else
                 ' 3 is All alarm types
                 blnResult = ResetAlarmSettingsAdoptedInDB(True)
-                blnResult = ResetAlarmSettingsAdoptedInDB(False)
+                blnResult = ResetAlarmSettingsAdoptedInDB(False) And blnResult
             End If
 
             DisplayAndLogStatus()
@@ -315,6 +316,7 @@ Partial Public Class fenlaLio
             objConnection.Close()
 
         Catch ex As Exception
+            objConnection.Close()
             lstboxStatus.Items.Add("* Error: updating Settings_Adopted failed.")
             lstboxStatus.Items.Add("Please ensure Alarm datatable is closed.")
 

@@ -21,7 +21,7 @@ Public Class StartTests
     Public Sub StartWithoutTheDatabaseSaysSoAndCloses()
         Using c As New Controller(blnFromStart:=True)
             Assert.True(Controller.PumpUntil(Function() c.Form.IsDisposed))
-            Assert.Equal({"Database not found. iBell Controller Plus is exiting."}, c.Seen)
+            Assert.Equal({"CheckDatabase() Error: Database folder " & c.Root & "\Database was not found.", "Database not found. iBell Controller Plus is exiting."}, c.Seen)
         End Using
     End Sub
 
