@@ -462,13 +462,13 @@ Partial Public Class fenlaLio
     'commands for Fire alarm
     Protected Sub StartFireAlarm()
         blnIsMobileAlarmUser = True
-        RunFireAlarmByMoblieOrDrill()
+        RunFireAlarmByMobileOrDrill()
     End Sub
 
     'Commands for Lockdown alarm
     Protected Sub StartLockdownAlarm()
         blnIsMobileAlarmUser = True
-        RunLockdownAlarmByMoblieOrDrill()
+        RunLockdownAlarmByMobileOrDrill()
     End Sub
 
     Protected Sub StartStopAlarm()
@@ -497,7 +497,7 @@ Partial Public Class fenlaLio
         ' and is ready to be processed.
 
         ' The listener will listen on the port
-        Dim obj As TcpListener = New TcpListener(localAddr, intcstPort)
+        Dim objListener As TcpListener = New TcpListener(localAddr, intcstPort)
 
         ' Client connection
         Dim objClient As TcpClient = New TcpClient
@@ -516,7 +516,7 @@ Partial Public Class fenlaLio
         dsData = New DataStore
 
         '-- Start listner
-        obj.Start()
+        objListener.Start()
 
         ' this is to notify users connections have been made
         logAlarmMessageAndAddToStatusBox(strcstStartServerNote)
@@ -529,8 +529,8 @@ Partial Public Class fenlaLio
                 ' need to include condition to ensure still have connection
                 If Not blnIsMobileAlarmSet Then
                     ' stop listening
-                    obj.Stop()
-                    obj = Nothing
+                    objListener.Stop()
+                    objListener = Nothing
 
                     ' need to carefully close all connection safety
                     CloseClientSocketsAndClearAllDictionaries()
@@ -543,7 +543,7 @@ Partial Public Class fenlaLio
                 intUserCode = 0
 
                 ' the question is to whether I will require increased client.
-                objClient = obj.AcceptTcpClient
+                objClient = objListener.AcceptTcpClient
 
                 'again close connections if uses stop alarm server
                 If Not blnIsMobileAlarmSet Then
@@ -551,8 +551,8 @@ Partial Public Class fenlaLio
                     logAlarmMessageAndAddToStatusBox(">> Mobile Alarm Server is exited...")
 
                     ' stop listening
-                    obj.Stop()
-                    obj = Nothing
+                    objListener.Stop()
+                    objListener = Nothing
 
                     ' need to carefully close all connection safety
                     CloseClientSocketsAndClearAllDictionaries()
@@ -648,7 +648,7 @@ Partial Public Class fenlaLio
                                 intUserCode = strMyCompleteMessage(2)
 
                                 Try
-                                    If Not Me(intUserCode) Then
+                                    If Not isConnectionValid(intUserCode) Then
                                         SendMessage(objClient, strcstInfoSessionEnded)
                                         logAlarmMessageAndAddToStatusBox("An alarm request was rejected for connection exit of the connection with ID: " & intUserCode)
                                         GoTo BreakAllLoopsInCurrentThread

@@ -379,7 +379,7 @@ Partial Public Class fenlaLio
                 Exit Sub
             End If
             If lstboxStatus.InvokeRequired Then
-                Dim MyDelegate As New PauseBellTimetableMaticallyCallback(AddressOf PauseBellTimetableAutomatically)
+                Dim MyDelegate As New PauseBellTimetableAutomaticallyCallback(AddressOf PauseBellTimetableAutomatically)
                 Me.Invoke(MyDelegate, New Object() {strMessage})
             Else
                 If btnPauseOrResumeTimetable.Text = "Pause Bell Timetable" Then

@@ -72,10 +72,10 @@ Partial Public Class fenlaLio
 
             ' While an alarm or drill runs, reloading alarm data and system data is deferred to a
             ' later tick.
-            Dim bln As Boolean = blnAlarmIsRunning Or blnDrillIsRunning
-            If bln Then
-               If blnAlarmIsRunningInfoShown <> bln Then
-                  blnAlarmIsRunningInfoShown = bln
+            Dim blnAlarmOrDrillIsRunning As Boolean = blnAlarmIsRunning Or blnDrillIsRunning
+            If blnAlarmOrDrillIsRunning Then
+               If blnAlarmIsRunningInfoShown <> blnAlarmOrDrillIsRunning Then
+                  blnAlarmIsRunningInfoShown = blnAlarmOrDrillIsRunning
                   logControllerMessageAndAddToStatusBox("An alarm/drill is runings. Auto-updating system data and alarm settings will be applied afterwards.")
                End If
             Else
@@ -141,7 +141,7 @@ Partial Public Class fenlaLio
       Try
          Dim blnFoundRow As Boolean = False
          Dim strDrillSettings As String
-         Dim dblDrillSettingID As Integer
+         Dim intDrillSettingID As Integer
          Dim blnIsBellAlarm As Boolean = True
 
          'use a new proc
@@ -233,7 +233,7 @@ Partial Public Class fenlaLio
                If AlarmDrillsReader("IsBell_Alarm") = blnIsBellDeviceType Then
                   blnFoundRow = True
 
-                  dblDrillSettingID = CInt(AlarmDrillsReader("ID"))
+                  intDrillSettingID = CInt(AlarmDrillsReader("ID"))
                   blnIsBellAlarm = CBool(AlarmDrillsReader("IsBell_Alarm"))
                   strDrillSettings = CStr(AlarmDrillsReader("Drill_Settings"))
                   'store drill info of the curr-day according to screen
@@ -304,15 +304,15 @@ Partial Public Class fenlaLio
             dbCmdPlus.CommandText = "EXECUTE spUpdateAlarmDrillAdopted"
 
             'Param: [@ID]
-            Dim dbParamMenuID = New OleDbParameter
-            With dbParamMenuID
+            Dim dbParamDrillSettingID = New OleDbParameter
+            With dbParamDrillSettingID
                .ParameterName = "inID"
                .OleDbType = OleDbType.Integer
                .Size = 20
-               .Value = dblDrillSettingID
+               .Value = intDrillSettingID
             End With
             ' OLE DB binds these positionally, so keep the order ID, adopted, update date.
-            dbCmdPlus.Parameters.Add(dbParamMenuID)
+            dbCmdPlus.Parameters.Add(dbParamDrillSettingID)
 
             'Param: [@inSettingsAdopted]
             Dim dbParamSettingsAdopted As OleDbParameter = New OleDbParameter
@@ -649,7 +649,7 @@ Partial Public Class fenlaLio
 
                PauseBellTimetableAndDrillScheduleAutomatically()  'drill schedule or bell timetable
 
-               Dim objAlarmName As String = CStr(lstboxAlarmNames.SelectedItem)
+               Dim strAlarmName As String = CStr(lstboxAlarmNames.SelectedItem)
 
                blnIsMobileAlarmUser = False
                blnDrillIsRunning = False
@@ -659,10 +659,10 @@ Partial Public Class fenlaLio
                blnDrillIsRunning = False 'resuming alarm is not drill
                blnAllClearIsRunning = False
 
-               If StartEmergencyAlarmOrAllClear(objAlarmName) Then
-                  logControllerMessageAndAddToStatusBox(objAlarmName & " was started by local user.")
+               If StartEmergencyAlarmOrAllClear(strAlarmName) Then
+                  logControllerMessageAndAddToStatusBox(strAlarmName & " was started by local user.")
                Else
-                  logControllerMessageAndAddToStatusBox(objAlarmName & " failed which was started by local user.")
+                  logControllerMessageAndAddToStatusBox(strAlarmName & " failed which was started by local user.")
                   blnAlarmIsRunning = False
                End If
 

@@ -49,7 +49,7 @@ Partial Public Class fenlaLio
                 End If
             End If
 
-            Dim intCan As Integer = 0
+            Dim intFailedDevices As Integer = 0
             Select Case intAlarmDeviceType
 
                 Case 1 'bell
@@ -62,12 +62,12 @@ Partial Public Class fenlaLio
                 Case 2 'audio
                     If RunAudioAlarm(strName) = False Then Return False
 
-                ' In "both" mode one working output is enough. intCan reaches 2, and the call
-                ' fails, only when bell and audio both fail.
+                ' In "both" mode one working output is enough. intFailedDevices reaches 2, and
+                ' the call fails, only when bell and audio both fail.
                 Case 3 'both
-                    If RunBellAlarm(strName) = False Then intCan += 1
-                    If RunAudioAlarm(strName) = False Then intCan += 1
-                    If intCan > 1 Then Return False
+                    If RunBellAlarm(strName) = False Then intFailedDevices += 1
+                    If RunAudioAlarm(strName) = False Then intFailedDevices += 1
+                    If intFailedDevices > 1 Then Return False
             End Select
 
             StartEmergencyAlarmOrAllClear = True
@@ -446,7 +446,7 @@ Partial Public Class fenlaLio
         ' then All Clear. With nothing running it offers All Clear instead.
         Dim blnTaskIsRunning As Boolean
         Dim blnTaskWasRunning As Boolean
-        Dim blnWasIsMobileAlarmUser As Boolean
+        Dim blnWasMobileAlarmUser As Boolean
         Dim strMessage As String = "" 'clear message
 
         'clear program what ever is running: fire, lockdown, all clear, bell drill, or alarm drill
@@ -457,9 +457,9 @@ Partial Public Class fenlaLio
         blnTaskWasRunning = blnDrillIsRunning
         ' Saved before any flag changes. The exception handler logs to the Alarm Log only for
         ' alarms that came from a mobile user.
-        blnWasIsMobileAlarmUser = blnIsMobileAlarmUser
+        blnWasMobileAlarmUser = blnIsMobileAlarmUser
 
-        Dim blnIsFire = False, blnIsDrill = False, blnIsAllClear = False
+        Dim blnIsAlarm = False, blnIsDrill = False, blnIsAllClear = False
 
         Try
             'confirm clear running task
@@ -471,7 +471,7 @@ Partial Public Class fenlaLio
                 strMessage = "Alarm is stopped by a local user."
 
 
-                blnIsFire = True
+                blnIsAlarm = True
             ElseIf blnDrillIsRunning Then
                 If MessageBox.Show("Are you sure you want to cancel the drill?", "Confirm Cancelling the Drill", MessageBoxButtons.YesNo) = MsgBoxResult.No Then
                     Exit Sub
@@ -492,9 +492,9 @@ Partial Public Class fenlaLio
                 Exit Sub
             End If
 
-            If blnIsFire Or blnIsDrill Or blnIsAllClear Then
+            If blnIsAlarm Or blnIsDrill Or blnIsAllClear Then
                 'stop alarm
-                If blnWasIsMobileAlarmUser Then
+                If blnWasMobileAlarmUser Then
                     ' Cleared before StopAlarm, so the mobile handlers do not treat this stop
                     ' as theirs.
                     blnIsMobileAlarmUser = False
@@ -520,7 +520,7 @@ Partial Public Class fenlaLio
 
         Catch ex As Exception
             logControllerMessageAndAddToStatusBox("* btnClearAlarm_Click() Exception: " & ex.Message)
-            If blnWasIsMobileAlarmUser Then objLog.TraceLog("* btnClearAlarm_Click() Exception: " & ex.Message, "Alarm Log")
+            If blnWasMobileAlarmUser Then objLog.TraceLog("* btnClearAlarm_Click() Exception: " & ex.Message, "Alarm Log")
 
         End Try
 
@@ -562,7 +562,7 @@ Partial Public Class fenlaLio
 
         Dim dtTemp As Date
 
-        Dim andDrillTypeNameTime As New DrillTypeNameTime
+        Dim objDrillTypeNameTime As New DrillTypeNameTime
         Dim blnContinue As Boolean = True
 
         Try
@@ -576,17 +576,17 @@ Partial Public Class fenlaLio
             End If
 
             Do While blnContinue
-                andDrillTypeNameTime = objDayDrillSettings.NextDrill
+                objDrillTypeNameTime = objDayDrillSettings.NextDrill
 
-                If andDrillTypeNameTime Is Nothing Then
+                If objDrillTypeNameTime Is Nothing Then
                     GetFirstIntervalForDrillSchedulingTimer = -2 'end of drills
                     lngDrillRingMilliSeconds = -1
                     blnContinue = False
                 Else
-                    If andDrillTypeNameTime.IsAlarm Then
+                    If objDrillTypeNameTime.IsAlarm Then
                         ' The date and the drill time are joined as text and parsed back, so
                         ' this depends on the current culture reading its own format.
-                        dtTemp = Convert.ToDateTime(dtDate & " " & andDrillTypeNameTime.Time)
+                        dtTemp = Convert.ToDateTime(dtDate & " " & objDrillTypeNameTime.Time)
 
                         Dim tsDifference As TimeSpan
 
@@ -606,8 +606,8 @@ Partial Public Class fenlaLio
             If GetFirstIntervalForDrillSchedulingTimer > 0 Then
 
                 Dim strMessage As String = "" 'clear message
-                If andDrillTypeNameTime.IsAlarm Then
-                    strMessage = andDrillTypeNameTime.Name & " alarm drill start time: " & andDrillTypeNameTime.Time.ToLongTimeString
+                If objDrillTypeNameTime.IsAlarm Then
+                    strMessage = objDrillTypeNameTime.Name & " alarm drill start time: " & objDrillTypeNameTime.Time.ToLongTimeString
                 End If
 
                 logControllerMessageAndAddToStatusBox(strMessage)
@@ -634,7 +634,7 @@ Partial Public Class fenlaLio
         GetNextIntervalForDrillSchedulingTimer = -1 'normal return value should be >0
 
         'find interval betwen start time and time now
-        Dim andDrillTypeNameTime As New DrillTypeNameTime
+        Dim objDrillTypeNameTime As New DrillTypeNameTime
 
         Dim strMessage As String = "" 'clear message
 
@@ -642,12 +642,12 @@ Partial Public Class fenlaLio
 
 
             'ignore missing time to avoid holing up of counterr
-            andDrillTypeNameTime = objDayDrillSettings.NextDrill
-            If Not andDrillTypeNameTime Is Nothing Then
+            objDrillTypeNameTime = objDayDrillSettings.NextDrill
+            If Not objDrillTypeNameTime Is Nothing Then
 
                 ' Uses Today rather than a passed date, so it only schedules for the current
                 ' day.
-                dtTime = Convert.ToDateTime(Today & " " & andDrillTypeNameTime.Time)
+                dtTime = Convert.ToDateTime(Today & " " & objDrillTypeNameTime.Time)
 
                 Dim tsDifference As TimeSpan
                 tsDifference = dtTime.Subtract(Now)
@@ -657,11 +657,11 @@ Partial Public Class fenlaLio
                 If GetNextIntervalForDrillSchedulingTimer > 0 Then
 
 
-                    If andDrillTypeNameTime.IsAlarm Then
-                        strMessage = "Next alarm drill " & andDrillTypeNameTime.Name & " start time: " & andDrillTypeNameTime.Time.ToLongTimeString
+                    If objDrillTypeNameTime.IsAlarm Then
+                        strMessage = "Next alarm drill " & objDrillTypeNameTime.Name & " start time: " & objDrillTypeNameTime.Time.ToLongTimeString
 
                     ElseIf intAlarmDeviceType = 1 Then 'bell only
-                        strMessage = andDrillTypeNameTime.Name & " start time: " & andDrillTypeNameTime.Time.ToLongTimeString
+                        strMessage = objDrillTypeNameTime.Name & " start time: " & objDrillTypeNameTime.Time.ToLongTimeString
                     End If
 
                 End If
@@ -763,19 +763,19 @@ Partial Public Class fenlaLio
     ''' Pause bell timetable and drill
     ''' </summary>
     ''' <remarks></remarks>
-    Protected Sub RunFireAlarmByMoblieOrDrill()
+    Protected Sub RunFireAlarmByMobileOrDrill()
         ' Raises the fire alarm for a mobile user or a scheduled drill, and runs on the UI
         ' thread.
         Dim strMessage As String = "" 'clear message
 
         ' Captured before StopAlarm and the flag changes. The message and the mobile-control
         ' reset depend on the request's original source.
-        Dim blnIsMobileResumeRequest As Boolean = blnIsMobileAlarmUser
+        Dim blnIsMobileAlarmRequest As Boolean = blnIsMobileAlarmUser
         Try
             If blnControllerIsClosing = True Then Exit Sub
 
             If lstboxStatus.InvokeRequired Then
-                Dim d As New RunFireAlarmByMoblieOrDrillCallback(AddressOf RunFireAlarmByMoblieOrDrill)
+                Dim d As New RunFireAlarmByMobileOrDrillCallback(AddressOf RunFireAlarmByMobileOrDrill)
                 Me.Invoke(d, New Object() {strMessage})
                 Exit Sub
             End If
@@ -794,7 +794,7 @@ Partial Public Class fenlaLio
             End If
 
             If StartEmergencyAlarmOrAllClear("Fire Alarm") Then
-                If blnIsMobileResumeRequest Then
+                If blnIsMobileAlarmRequest Then
                     strMessage = "* Fire alarm applied by a mobile alarm user."
                     ' The mobile lock is released only when the alarm started. A failed start
                     ' leaves it set.
@@ -819,20 +819,20 @@ Partial Public Class fenlaLio
     End Sub
 
     ''' <summary>
-    ''' Lockdown counterpart of RunFireAlarmByMoblieOrDrill, with the same order of steps and
+    ''' Lockdown counterpart of RunFireAlarmByMobileOrDrill, with the same order of steps and
     ''' flag rules.
     ''' </summary>
-    Protected Sub RunLockdownAlarmByMoblieOrDrill()
+    Protected Sub RunLockdownAlarmByMobileOrDrill()
         Dim strMessage As String = "" 'clear message
 
         ' Captured before StopAlarm and the flag changes, for the same reason as in the fire
         ' handler.
-        Dim blnIsMobileResumeRequest As Boolean = blnIsMobileAlarmUser
+        Dim blnIsMobileAlarmRequest As Boolean = blnIsMobileAlarmUser
         Try
             If blnControllerIsClosing = True Then Exit Sub
 
             If lstboxStatus.InvokeRequired Then
-                Dim d As New RunLockdownAlarmByMoblieOrDrillCallback(AddressOf RunLockdownAlarmByMoblieOrDrill)
+                Dim d As New RunLockdownAlarmByMobileOrDrillCallback(AddressOf RunLockdownAlarmByMobileOrDrill)
                 Me.Invoke(d, New Object() {strMessage})
             Else
                 'stop other alarms first
@@ -849,7 +849,7 @@ Partial Public Class fenlaLio
                 End If
 
                 If StartEmergencyAlarmOrAllClear("Lockdown Alarm") Then
-                    If blnIsMobileResumeRequest Then
+                    If blnIsMobileAlarmRequest Then
                         strMessage = "* Lockdown alarm applied by a mobile alarm user."
                         blnIsMobileAlarmControlSet = False 'reset variable to alow new mobile alarm control
                         objLog.TraceLog(strMessage, "Alarm Log")
@@ -867,7 +867,7 @@ Partial Public Class fenlaLio
 
 
         Catch ex As Exception
-            logControllerMessageAndAddToStatusBox("* LockdownAlarmRunByMoblieOrDrill() Exception: " & ex.Message)
+            logControllerMessageAndAddToStatusBox("* LockdownAlarmRunByMobileOrDrill() Exception: " & ex.Message)
 
         End Try
 

@@ -756,10 +756,10 @@ Partial Public Class fenlaLio
 #End Region
 
 #Region "Delegate for Emergency Alarm Operation"
-    Protected Delegate Sub PauseBellTimetableMaticallyCallback(ByVal [text] As String)
+    Protected Delegate Sub PauseBellTimetableAutomaticallyCallback(ByVal [text] As String)
     Protected Delegate Sub ResumeBellTimetableAutomaticallyCallback(ByVal [text] As String)
-    Protected Delegate Sub RunFireAlarmByMoblieOrDrillCallback(ByVal [text] As String)
-    Protected Delegate Sub RunLockdownAlarmByMoblieOrDrillCallback(ByVal [text] As String)
+    Protected Delegate Sub RunFireAlarmByMobileOrDrillCallback(ByVal [text] As String)
+    Protected Delegate Sub RunLockdownAlarmByMobileOrDrillCallback(ByVal [text] As String)
     Protected Delegate Sub RunAllClearByMobileOrDrillCallback(ByVal [text] As String)
     Protected Delegate Sub StopAlarmByMobileUserCallback(ByVal [text] As String)
     Protected Delegate Sub PauseOrResumeBellTimetableByDrillCallback(ByVal [text] As String)

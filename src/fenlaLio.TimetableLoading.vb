@@ -785,22 +785,22 @@ Partial Public Class fenlaLio
         blnRingtonAudioIsAccessible = CheckRingtonAudioFile()
         ' Static, kept across ticks. The "operational" balloon is shown only on the change from a
         ' failed state, while failure balloons are shown on every check.
-        Static s_strPreviousStatus As Object = False
+        Static s_blnPreviousStatus As Boolean = False
 
         Select Case intBellDeviceType
             Case 1
                 If blnRelayIsConnected Then
                     If blnDatabaseIsAccessible Then
-                        If Not s_strPreviousStatus Then
+                        If Not s_blnPreviousStatus Then
                             ShowStatusInBalloontip(False, "iBell Controller Plus is operational")
-                            s_strPreviousStatus = True
+                            s_blnPreviousStatus = True
                         End If
                     Else
-                        s_strPreviousStatus = False
+                        s_blnPreviousStatus = False
                         ShowStatusInBalloontip(True, "iBell database is not accessible")
                     End If
                 Else
-                    s_strPreviousStatus = False
+                    s_blnPreviousStatus = False
                     ShowStatusInBalloontip(True, "iBell Controller Plus is not operational")
                 End If
 
@@ -808,38 +808,38 @@ Partial Public Class fenlaLio
             Case 2
                 If CheckRingtonAudioFile() Then
                     If blnDatabaseIsAccessible Then
-                        If Not s_strPreviousStatus Then
-                            s_strPreviousStatus = True
+                        If Not s_blnPreviousStatus Then
+                            s_blnPreviousStatus = True
                             ShowStatusInBalloontip(False, "iBell Controller Plus is operational")
                         End If
                     Else
-                        s_strPreviousStatus = False
+                        s_blnPreviousStatus = False
                         ShowStatusInBalloontip(True, "iBell database is not accessible")
                     End If
                 Else
-                    s_strPreviousStatus = False
+                    s_blnPreviousStatus = False
                     ShowStatusInBalloontip(True, "iBell Controller Plus is not operational")
                 End If
 
             Case 3
                 If blnRingtonAudioIsAccessible And blnRelayIsConnected Then
                     If blnDatabaseIsAccessible Then
-                        If Not s_strPreviousStatus Then
-                            s_strPreviousStatus = True
+                        If Not s_blnPreviousStatus Then
+                            s_blnPreviousStatus = True
                             ShowStatusInBalloontip(False, "iBell Controller Plus is operational")
                         End If
 
                     Else
-                        s_strPreviousStatus = False
+                        s_blnPreviousStatus = False
                         ShowStatusInBalloontip(True, "iBell database is not accessible")
                     End If
 
                 ElseIf Not blnRingtonAudioIsAccessible And Not blnRelayIsConnected Then
-                    s_strPreviousStatus = False
+                    s_blnPreviousStatus = False
                     ShowStatusInBalloontip(True, "iBell Controller Plus is not operational")
 
                 ElseIf Not blnRingtonAudioIsAccessible And blnRelayIsConnected Then
-                    s_strPreviousStatus = False
+                    s_blnPreviousStatus = False
                     If blnDatabaseIsAccessible Then
                         ShowStatusInBalloontip(True, "Audio bell is not operational")
                     Else
@@ -847,7 +847,7 @@ Partial Public Class fenlaLio
                     End If
 
                 Else
-                    s_strPreviousStatus = False
+                    s_blnPreviousStatus = False
                     If blnDatabaseIsAccessible Then
                         ShowStatusInBalloontip(True, "Electrical bell is not operational")
                     Else
