@@ -166,8 +166,7 @@ Public Class fclsLoginControllerPlus
         Dim strPassword As String = txtboxPassword.Text.Trim
         Dim blnPassed As Boolean = False
         Try
-            Dim objUser As iBell_Plus_Lib.User = New iBell_Plus_Lib.User
-            objUser = GetUserInfobyUsername(strLoginName)
+            Dim objUser As iBell_Plus_Lib.User = GetUserInfobyUsername(strLoginName)
             If objUser IsNot Nothing Then
                 If strPassword = objUser.Password Then
                     blnPassed = True

@@ -169,7 +169,7 @@ Partial Public Class fenlaLio
                         lstboxAlarmNames.Items.Clear()  ' erase previous data
 
                         ' set up alarm names list
-                        Dim ltAlarmNames As List(Of String) = New List(Of String)
+                        Dim ltAlarmNames As List(Of String)
 
                         If intAlarmDeviceType = 1 Then
                             ltAlarmNames = ltBellAlarmNames
@@ -269,10 +269,8 @@ Partial Public Class fenlaLio
         Dim objConnection As OleDb.OleDbConnection = New OleDb.OleDbConnection(strDbConnectionString)
         ' Create an OleDbCommand object and set its properties.
         Dim objOLECommand As New OleDb.OleDbCommand
-        objOLECommand.Connection = objConnection
 
         '-- reset the setting_adopted to False when a user made changes.
-        objOLECommand = New OleDb.OleDbCommand
         objOLECommand.Connection = objConnection
         objOLECommand.CommandText = "EXECUTE spUpdateAlarmAdoptedByType"
 
@@ -500,7 +498,7 @@ Partial Public Class fenlaLio
         Dim objListener As TcpListener = New TcpListener(localAddr, intcstPort)
 
         ' Client connection
-        Dim objClient As TcpClient = New TcpClient
+        Dim objClient As TcpClient
         Dim intRandomNumberID As Integer = 0
         Dim myReadBuffer() As Byte
         Dim strMyCompleteMessage() As String
@@ -509,7 +507,6 @@ Partial Public Class fenlaLio
         Dim intUserCode As Integer = -1
         Dim strDataType As String = ""
         Dim strClientMessage As String = ""
-        Dim strServerMessage As String
         Dim strUserName As String = ""
 
         ' start data store data object. Note all open requests need to store at the same place.
@@ -627,10 +624,6 @@ Partial Public Class fenlaLio
                                     objRandomGenerator.GetBytes(bytRandom)
                                 End Using
                                 intRandomNumberID = CInt(BitConverter.ToUInt32(bytRandom, 0) Mod 2147483647UI) + 1
-
-
-                                ' from client message to generate a server response
-                                strServerMessage = "Login|" & strClientMessage & "|" & intRandomNumberID & "$"
 
                                 addTextToStatusBox(">> Processing login request from user: " & strUserName & "  with ID: " & intRandomNumberID)
 

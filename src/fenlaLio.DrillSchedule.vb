@@ -354,15 +354,13 @@ Partial Public Class fenlaLio
    End Function
 
    Public Function GetBellAlarmNamePatternByName(ByVal strName As String) As BellAlarmNamePattern
-      Dim objBellNamePattern As New BellAlarmNamePattern
-
       Try
          If ltBellAlarmNamePattern.Count > 0 Then
             For Each objPattern As BellAlarmNamePattern In ltBellAlarmNamePattern
                ' Matching ignores case and the first match wins. Returns Nothing when there is no
                ' match or when strName is Nothing (the exception is caught), so callers must test
                ' for Nothing.
-               If objPattern.Name.ToString.ToLower = strName.ToLower Then
+               If objPattern.Name.ToLower = strName.ToLower Then
                   'matched alarm name was found, so quit loop
                   Return objPattern
                End If
@@ -383,7 +381,7 @@ Partial Public Class fenlaLio
             For Each objSettings As AlarmAudioSettings In ltAlarmAudioSettings
                ' There is no early exit, so the last case-insensitive match wins. With no match,
                ' or on an exception, this returns an empty AlarmAudioSettings, never Nothing.
-               If objSettings.Name.ToString.ToLower = strName.ToLower Then
+               If objSettings.Name.ToLower = strName.ToLower Then
                   objAudioSettings = objSettings
                End If
             Next
@@ -516,8 +514,7 @@ Partial Public Class fenlaLio
          If objDayDrillSettings.IsBellMode Then
             'run a bell drill
             If Not blnDrillIsAllClear Then
-               Dim objAlarmBellNamePattern As New BellAlarmNamePattern
-               objAlarmBellNamePattern = GetBellAlarmNamePatternByName(strDrillName)
+               Dim objAlarmBellNamePattern As BellAlarmNamePattern = GetBellAlarmNamePatternByName(strDrillName)
 
                If objAlarmBellNamePattern IsNot Nothing Then
                   objAlarmBellSettings = New AlarmBellSettings(objAlarmBellNamePattern.Name, objAlarmBellNamePattern.Pattern)
@@ -558,8 +555,7 @@ Partial Public Class fenlaLio
 
                'start bell play for audio alarm system as well
                If intAlarmDeviceType = ScreeningSettings.ControllerType.ePfMiniAudioAndBell Then
-                  Dim objAlarmBellNamePattern As New BellAlarmNamePattern
-                  objAlarmBellNamePattern = GetBellAlarmNamePatternByName(strDrillName)
+                  Dim objAlarmBellNamePattern As BellAlarmNamePattern = GetBellAlarmNamePatternByName(strDrillName)
 
                   If objAlarmBellNamePattern IsNot Nothing Then
                      objAlarmBellSettings = New AlarmBellSettings(objAlarmBellNamePattern.Name, objAlarmBellNamePattern.Pattern)
@@ -691,8 +687,7 @@ Partial Public Class fenlaLio
          ' paused even if the alarm is not set up.
          PauseBellTimetableAndDrillScheduleAutomatically()  'drill schedule or bell timetable
 
-         Dim objAlarmBellNamePattern As New BellAlarmNamePattern
-         objAlarmBellNamePattern = GetBellAlarmNamePatternByName(strAlarmName)
+         Dim objAlarmBellNamePattern As BellAlarmNamePattern = GetBellAlarmNamePatternByName(strAlarmName)
 
          If objAlarmBellNamePattern IsNot Nothing Then
             objAlarmBellSettings = New AlarmBellSettings(objAlarmBellNamePattern.Name, objAlarmBellNamePattern.Pattern)
@@ -707,8 +702,7 @@ Partial Public Class fenlaLio
          End If
 
         If objAlarmBellSettings.RingPausePairNum > 0 Then
-            Dim objNextBellRingItem As AlarmBellRingAndPauseDuration = New AlarmBellRingAndPauseDuration
-            objNextBellRingItem = objAlarmBellSettings.NextBellItem
+            Dim objNextBellRingItem As AlarmBellRingAndPauseDuration = objAlarmBellSettings.NextBellItem
             If objNextBellRingItem IsNot Nothing Then
                'start alarm bell device now
                'Crucial code for BellSchedulingTimer.Interval (for exact drill length)
@@ -733,12 +727,9 @@ Partial Public Class fenlaLio
 
    Private Function RunAudioAlarm(ByVal strAlarmName As String) As Boolean
       RunAudioAlarm = False 'as default value
-      objAlarmAudioSettings = New AlarmAudioSettings
-      ' GetAudioAlarm_AllClearSettingsByName never returns Nothing, so AudioFileName below is safe
-      ' to read. An unknown name passes empty settings to StartAudioAlarm.
+      ' GetAudioAlarm_AllClearSettingsByName never returns Nothing. An unknown name passes empty
+      ' settings to StartAudioAlarm.
       objAlarmAudioSettings = GetAudioAlarm_AllClearSettingsByName(strAlarmName)
-
-      Dim strAudioFilePath As String = str_iBellRoot & "\Audio Files\" & objAlarmAudioSettings.AudioFileName
 
       ' When StartAudioAlarm fails, the function returns its default False.
       If StartAudioAlarm(objAlarmAudioSettings) Then Return True

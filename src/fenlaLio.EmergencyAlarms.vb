@@ -92,7 +92,7 @@ Partial Public Class fenlaLio
             'pause drill and timetable automatically
             PauseBellTimetableAndDrillScheduleAutomatically()
 
-            Dim objNamePattern As New BellAlarmNamePattern
+            Dim objNamePattern As BellAlarmNamePattern
 
 
             Select Case intAlarmDeviceType
@@ -108,10 +108,9 @@ Partial Public Class fenlaLio
 
                     ' A pattern with no ring/pause pairs counts as not set up.
                     If objAlarmBellSettings.RingPausePairNum > 0 Then
-                        Dim objBellSchedule As New AlarmBellRingAndPauseDuration
                         ' NextBellItem moves the pattern to its first item. CurrentBellItem
                         ' then supplies that item's ring length for the timer handler.
-                        objBellSchedule = objAlarmBellSettings.NextBellItem
+                        Dim objBellSchedule As AlarmBellRingAndPauseDuration = objAlarmBellSettings.NextBellItem
 
 
                         If Not objBellSchedule Is Nothing Then
@@ -135,11 +134,7 @@ Partial Public Class fenlaLio
                     StartAllClear = True
                 Case 2 'audio
 
-                    objAlarmAudioSettings = New AlarmAudioSettings
-
                     objAlarmAudioSettings = GetAudioAlarm_AllClearSettingsByName(strName)
-
-                    Dim strAudioFile = String.Concat(str_iBellRoot, "\", "Audio Files\", objAlarmAudioSettings.AudioFileName)
 
                     If StartAudioAlarm(objAlarmAudioSettings) Then
                         StartAllClear = True
@@ -152,12 +147,7 @@ Partial Public Class fenlaLio
                 ' bell pattern still returns False after the audio has already started.
                 Case 3 'both
                     'audio
-                    objAlarmAudioSettings = New AlarmAudioSettings
-
                     objAlarmAudioSettings = GetAudioAlarm_AllClearSettingsByName(strName)
-
-                    Dim strSoundFile = String.Concat(str_iBellRoot, "\", "Audio Files\", objAlarmAudioSettings.AudioFileName)
-
 
                     If StartAudioAlarm(objAlarmAudioSettings) Then
                         StartAllClear = True
@@ -186,8 +176,7 @@ Partial Public Class fenlaLio
                     Else
                         objAlarmBellSettings = New AlarmBellSettings(objNamePattern.Name, objNamePattern.Pattern)
                         If objAlarmBellSettings.RingPausePairNum > 0 Then
-                            Dim objBellSchedule As New AlarmBellRingAndPauseDuration
-                            objBellSchedule = objAlarmBellSettings.NextBellItem
+                            Dim objBellSchedule As AlarmBellRingAndPauseDuration = objAlarmBellSettings.NextBellItem
 
 
                             If Not objBellSchedule Is Nothing Then
@@ -249,9 +238,7 @@ Partial Public Class fenlaLio
 
             'prompt user to see if he want to run all clear
             If blnAllClearIsSetup Then
-                ' MessageBox.Show returns a DialogResult and is compared with MsgBoxResult.
-                ' DialogResult.Yes and MsgBoxResult.Yes have the same value, 6.
-                If MessageBox.Show("Do you want to run All-Clear?", "Confirm Running All-Clear", MessageBoxButtons.YesNo) = MsgBoxResult.Yes Then
+                If MessageBox.Show("Do you want to run All-Clear?", "Confirm Running All-Clear", MessageBoxButtons.YesNo) = DialogResult.Yes Then
 
 
                     PromptAndRunAllClear = True
@@ -444,17 +431,12 @@ Partial Public Class fenlaLio
     Private Sub btnClearAlarm_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnClearAlarm.Click
         ' Stops whatever is running, checked in priority order: emergency alarm, then drill,
         ' then All Clear. With nothing running it offers All Clear instead.
-        Dim blnTaskIsRunning As Boolean
-        Dim blnTaskWasRunning As Boolean
         Dim blnWasMobileAlarmUser As Boolean
         Dim strMessage As String = "" 'clear message
 
         'clear program what ever is running: fire, lockdown, all clear, bell drill, or alarm drill
         'seperate by name in case need specific name for logging purposes
 
-        'Save current task status for testing clear program worked
-        blnTaskIsRunning = blnAlarmIsRunning
-        blnTaskWasRunning = blnDrillIsRunning
         ' Saved before any flag changes. The exception handler logs to the Alarm Log only for
         ' alarms that came from a mobile user.
         blnWasMobileAlarmUser = blnIsMobileAlarmUser
@@ -464,7 +446,7 @@ Partial Public Class fenlaLio
         Try
             'confirm clear running task
             If blnAlarmIsRunning Then
-                If MessageBox.Show("Are you sure you want to stop the emergency alarm?", "Confirm Stopping Alarm", MessageBoxButtons.YesNo) = MsgBoxResult.No Then
+                If MessageBox.Show("Are you sure you want to stop the emergency alarm?", "Confirm Stopping Alarm", MessageBoxButtons.YesNo) = DialogResult.No Then
                     Exit Sub
                 End If
 
@@ -473,14 +455,14 @@ Partial Public Class fenlaLio
 
                 blnIsAlarm = True
             ElseIf blnDrillIsRunning Then
-                If MessageBox.Show("Are you sure you want to cancel the drill?", "Confirm Cancelling the Drill", MessageBoxButtons.YesNo) = MsgBoxResult.No Then
+                If MessageBox.Show("Are you sure you want to cancel the drill?", "Confirm Cancelling the Drill", MessageBoxButtons.YesNo) = DialogResult.No Then
                     Exit Sub
                 End If
 
                 strMessage = "Alarm drill is cancelled by a local user."
                 blnIsDrill = True
             ElseIf blnAllClearIsRunning Then
-                If MessageBox.Show("Are you sure you want to stop All-Clear?", "Confirm Stopping All-Clear", MessageBoxButtons.YesNo) = MsgBoxResult.No Then
+                If MessageBox.Show("Are you sure you want to stop All-Clear?", "Confirm Stopping All-Clear", MessageBoxButtons.YesNo) = DialogResult.No Then
                     Exit Sub
                 End If
                 strMessage = "All-Clear is stopped by a local user"
@@ -562,7 +544,7 @@ Partial Public Class fenlaLio
 
         Dim dtTemp As Date
 
-        Dim objDrillTypeNameTime As New DrillTypeNameTime
+        Dim objDrillTypeNameTime As DrillTypeNameTime
         Dim blnContinue As Boolean = True
 
         Try
@@ -634,7 +616,7 @@ Partial Public Class fenlaLio
         GetNextIntervalForDrillSchedulingTimer = -1 'normal return value should be >0
 
         'find interval betwen start time and time now
-        Dim objDrillTypeNameTime As New DrillTypeNameTime
+        Dim objDrillTypeNameTime As DrillTypeNameTime
 
         Dim strMessage As String = "" 'clear message
 

@@ -365,10 +365,8 @@ Partial Public Class fenlaLio
         If strUsername.Length >= 2 Then
             strUsername = strUsername.ToLower()
             Try
-                Dim objUser As New User
-
                 'Get the user information from the database
-                objUser = GetUserInfobyUsername(strUsername)
+                Dim objUser As User = GetUserInfobyUsername(strUsername)
 
                 'Condition: if username does not exist
                 If objUser Is Nothing Then

@@ -47,9 +47,8 @@ Partial Public Class fenlaLio
             ' redraw below is skipped.
             Dim intNewTrafficLightIndex As Integer = intPreviousTrafficLightIndex
             ' Holds the code from CheckAlarmAudioFile, where 0 means OK and 1 to 4 name the faulty
-            ' alarm files. Because it is an Object, the comparisons below are late bound, which
-            ' needs Option Strict Off.
-            Dim blnPreviousAlarmAudioAccessibleCode As Object
+            ' alarm files.
+            Dim intAlarmAudioCode As Integer
 
             'First handle the iBell device status reminders
             If intPreviousBellDevice <> intBellDeviceType _
@@ -236,10 +235,10 @@ Partial Public Class fenlaLio
                 End If
 
                 ' Checked for every alarm type but used only for types 2 and 3.
-                blnPreviousAlarmAudioAccessibleCode = CheckAlarmAudioFile()
+                intAlarmAudioCode = CheckAlarmAudioFile()
                 If intAlarmDeviceType = 2 Then
                     ' A code outside 0 to 4 leaves the label blank and shows no message.
-                    Select Case (blnPreviousAlarmAudioAccessibleCode)
+                    Select Case (intAlarmAudioCode)
                         Case 0 'Audio alarm is OK
                             strAlarmMessage = "Audio alarm is operational"
 
@@ -267,25 +266,25 @@ Partial Public Class fenlaLio
                 End If
 
                 If intAlarmDeviceType = 3 Then 'For both electrical bell and audio 
-                    If blnPreviousAlarmAudioAccessibleCode = 0 And blnRelayIsConnected Then
+                    If intAlarmAudioCode = 0 And blnRelayIsConnected Then
                         strAlarmMessage = "Alarm is operational"
                         ' Type 3 also traces the success message, while types 1 and 2 trace
                         ' warnings only.
                         objLog.TraceLog(strAlarmMessage, "Alarm Log")
 
-                    ElseIf blnPreviousAlarmAudioAccessibleCode <> 0 And blnRelayIsConnected Then
+                    ElseIf intAlarmAudioCode <> 0 And blnRelayIsConnected Then
 
                         strAlarmMessage = "Warning: Audio alarm is Not operational"
                         strAlarmLogMessage = strAlarmMessage
                         lblAlarmWarning.Text = "Audio Alarm Fault"
 
-                    ElseIf blnPreviousAlarmAudioAccessibleCode = 0 And Not blnRelayIsConnected Then
+                    ElseIf intAlarmAudioCode = 0 And Not blnRelayIsConnected Then
 
                         strAlarmMessage = "Warning: Bell alarm is Not operational"
                         strAlarmLogMessage = strAlarmMessage
                         lblAlarmWarning.Text = "Bell Alarm Fault"
 
-                    ElseIf blnPreviousAlarmAudioAccessibleCode <> 0 And Not blnRelayIsConnected Then
+                    ElseIf intAlarmAudioCode <> 0 And Not blnRelayIsConnected Then
 
                         strAlarmMessage = "Warning: Alarm is Not operational"
                         strAlarmLogMessage = strAlarmMessage
@@ -520,13 +519,9 @@ Partial Public Class fenlaLio
             ' it acts only on changes.
             DisplayAndLogStatus()
 
-            Dim objRetrievedMobileAlarmSetting As Object = Nothing
-            objRetrievedMobileAlarmSetting = objSystemInfo.SystemData.SetMobileAlarm
-
-            ' Comparing a Boolean with an Object is late bound. ProcessMobileAlarmSetting runs
-            ' only when the setting changes.
-            If blnIsMobileAlarmSet <> objRetrievedMobileAlarmSetting Then
-                blnIsMobileAlarmSet = CBool(objRetrievedMobileAlarmSetting)
+            ' ProcessMobileAlarmSetting runs only when the setting changes.
+            If blnIsMobileAlarmSet <> objSystemInfo.SystemData.SetMobileAlarm Then
+                blnIsMobileAlarmSet = objSystemInfo.SystemData.SetMobileAlarm
                 ProcessMobileAlarmSetting(blnIsMobileAlarmSet)
             End If
 

@@ -201,8 +201,6 @@ Partial Public Class fenlaLio
     '''   The method to set up the time interval for the MidnightOperationTimer.
     ''' </summary>
     Private Sub SetupIntervalForMidnightOperationTimer()
-        Dim blnIsActivated As Boolean = False
-
         Try
             ' The time string is appended straight after the date with no separator, so it must
             ' bring its own leading space. If it can't be parsed, the catch below logs it and the
@@ -224,11 +222,7 @@ Partial Public Class fenlaLio
                 MidnightOperationTimer.Stop()
                 MidnightOperationTimer.Interval = lngIntervalInSeconds * 1000
                 MidnightOperationTimer.Start()
-                blnIsActivated = True
-
-                If blnIsActivated = True Then
-                    logControllerMessageAndAddToStatusBox("Tomorrow's data loading time is set up.")
-                End If
+                logControllerMessageAndAddToStatusBox("Tomorrow's data loading time is set up.")
 
             ElseIf blnTomorrowSettingsIsLoaded = False Then
                 MidnightOperationTimer.Stop()
