@@ -180,7 +180,7 @@ Public Class fclsLoginControllerPlus
                     If intAdminCounter < gcintMaxAdminLoginAttempts Then
                         MsgBox("Invalid username or password.")
                     Else
-                        MsgBox("Invalid username or password. " + Chr(13) + Chr(10) + "Login attempts failed.")
+                        MsgBox("Invalid username or password. " + vbCrLf + "Login attempts failed.")
                         DialogResult = Windows.Forms.DialogResult.No
                         Me.Close()
                     End If
@@ -188,7 +188,7 @@ Public Class fclsLoginControllerPlus
                     If intLoginCounter < gcintMaxLoginAttempts Then
                         MsgBox("Invalid username or password.")
                     Else
-                        MsgBox("Invalid username or password. " + Chr(13) + Chr(10) + "Login attempts failed.")
+                        MsgBox("Invalid username or password. " + vbCrLf + "Login attempts failed.")
                         DialogResult = Windows.Forms.DialogResult.No
                         Me.Close()
                     End If

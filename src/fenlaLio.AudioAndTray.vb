@@ -145,7 +145,7 @@ Partial Public Class fenlaLio
     ''' missing.
     ''' </summary>
     Private Function CheckAlarmAudioFile() As Integer
-        Dim iErrorCode As Integer = 0
+        Dim iErrorCode As Integer = gintAudioReady
 
         ' Cleared first so that an exception or any nonzero code leaves it False. It becomes True
         ' only when the result is 0.
@@ -156,13 +156,13 @@ Partial Public Class fenlaLio
 
             ' Verify the Audio Files folder exists
             If Not Directory.Exists(strAudioFileFolderLocation) Then
-                iErrorCode = 1
+                iErrorCode = gintNoAudioFolder
             Else
                 'Verify the Fire-Alarm audio file exists
                 Dim strFireAlarmAudioFileLocationAndBaseName As String = strAudioFileFolderLocation & "\Fire-Alarm"
                 If Not File.Exists(strFireAlarmAudioFileLocationAndBaseName & ".mp3") AndAlso Not File.Exists(strFireAlarmAudioFileLocationAndBaseName & ".wav") Then
                     blnAlarmAudioIsAccessible = False
-                    iErrorCode = 2                           ' 2: The Fire-Alarm audio file is missing.
+                    iErrorCode = gintNoFireAlarmAudio ' The Fire-Alarm audio file is missing.
                 End If
 
                 'Verify the Lockdown-Alarm audio file exists
@@ -170,10 +170,10 @@ Partial Public Class fenlaLio
                 If Not File.Exists(strLockdownAlarmAudioFileLocation & ".mp3") AndAlso Not File.Exists(strLockdownAlarmAudioFileLocation & ".wav") Then
                     ' The folder exists on this path, so a nonzero code here can only be 2, and
                     ' both files are missing.
-                    If iErrorCode <> 0 Then
-                        iErrorCode = 4                       ' 4: Both Fire-Alarm and Lockdown-Alarm audio files are missing.
+                    If iErrorCode <> gintAudioReady Then
+                        iErrorCode = gintNoFireAndLockdownAudio ' Both Fire-Alarm and Lockdown-Alarm audio files are missing.
                     Else
-                        iErrorCode = 3                       ' 3: The Lockdown-Alarm audio file is missing.
+                        iErrorCode = gintNoLockdownAudio ' The Lockdown-Alarm audio file is missing.
                     End If
                 End If
             End If
@@ -185,7 +185,7 @@ Partial Public Class fenlaLio
             Return iErrorCode
         End Try
 
-        If iErrorCode = 0 Then
+        If iErrorCode = gintAudioReady Then
             blnAlarmAudioIsAccessible = True
         End If
 

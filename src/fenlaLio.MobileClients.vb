@@ -169,7 +169,7 @@ Partial Public Class fenlaLio
             intVerificationCode = verifyAlarmLogin(strUsername, password, intCnnID)
             strReplyMessage = strcstReplyPrefix
 
-            If intVerificationCode = 1 Then
+            If intVerificationCode = intcstLoginSucceeded Then
                 'Log this mobile alarm user connection.
 
                 If ID_Verification_dict.ContainsKey(intCnnID) Then
@@ -186,7 +186,7 @@ Partial Public Class fenlaLio
                 strReplyMessage = strReplyMessage & "Verified"
                 strResult = "Verified"
                 logAlarmMessageAndAddToStatusBox("The mobile alarm user: " & strUsername & " logged in.")
-            ElseIf intVerificationCode = -1 Then
+            ElseIf intVerificationCode = intcstLoginFailed Then
                 'Update verification information in ID_Verification_dict
                 If ID_Verification_dict.ContainsKey(intCnnID) Then
                     ID_Verification_dict.Remove(intCnnID)
@@ -194,7 +194,7 @@ Partial Public Class fenlaLio
                 ID_Verification_dict(intCnnID) = False
                 strReplyMessage = strReplyMessage & strcstIncorrectLoginInfo
                 strResult = strcstIncorrectLoginInfo
-            ElseIf intVerificationCode = 0 Then
+            ElseIf intVerificationCode = intcstNoPermission Then
                 'Clear this mobile alarm user connection info 
                 If ID_Verification_dict.ContainsKey(intCnnID) Then
                     RemoveUserInfoByID(intCnnID)
@@ -359,7 +359,7 @@ Partial Public Class fenlaLio
     ''' </summary>
     ''' <remarks></remarks>
     Private Function verifyAlarmLogin(strUsernm As String, strPassword As String, intCnnID As Integer) As Integer
-        Dim intResult As Integer = -1 'to initialize intResult to "Wrong Password"
+        Dim intResult As Integer = intcstLoginFailed 'to initialize intResult to "Wrong Password"
         strUsername = strUsernm.Trim
 
         If strUsername.Length >= 2 Then
@@ -370,16 +370,16 @@ Partial Public Class fenlaLio
 
                 'Condition: if username does not exist
                 If objUser Is Nothing Then
-                    intResult = -1
+                    intResult = intcstLoginFailed
                     Return intResult
                 End If
 
                 If objUser.UserType < 2 Then
-                    intResult = 0   'to set result to "No alarm permission"
+                    intResult = intcstNoPermission   'to set result to "No alarm permission"
                 Else
                     'Condition: if username and password match
                     If strPassword = objUser.Password Then
-                        intResult = 1 'to set result to "Correct"
+                        intResult = intcstLoginSucceeded 'to set result to "Correct"
 
                         'Remove the old username of this connection from ID_Username_dict
                         If ID_Username_dict.ContainsKey(intCnnID) Then
@@ -392,14 +392,14 @@ Partial Public Class fenlaLio
                         'Add the user to the dictionary ID_Username_dict
                         ID_Username_dict(intCnnID) = strUsername
                     Else
-                        intResult = -1
+                        intResult = intcstLoginFailed
                     End If
                 End If
 
             Catch ex As Exception
                 logControllerMessageAndAddToStatusBox("verifyAlarmLogin() Exception: " & ex.Message)
                 objLog.TraceLog("verifyAlarmLogin() Exception: " & ex.Message, "Alarm Log")
-                Return 0
+                Return intcstNoPermission
             End Try
         End If
         Return intResult
@@ -564,10 +564,10 @@ Partial Public Class fenlaLio
             Dim duration As TimeSpan = Now.Subtract(ID_ConnetionStartTime_dict(intCnnID))
             Dim secondLength As Long = 0
             Dim secondsPerDay As Long = 24 * 60 * 60
-            Dim secondsPerHour As Long = 36005
+            Dim secondsPerHour As Long = 3600
             Dim secondsPerMinute As Long = 60
             secondLength = duration.Days * secondsPerDay + duration.Hours * secondsPerHour + duration.Minutes * secondsPerMinute + duration.Seconds
-            If secondLength > 180 Then
+            If secondLength > intcstMaxConnectionTime Then
                 Result = True
 
                 'Disconnect by server when time is out
@@ -598,7 +598,7 @@ Partial Public Class fenlaLio
         Dim startTime As DateTime
         Dim secondLength As Long = 0
         Dim secondsPerDay As Long = 24 * 60 * 60
-        Dim secondsPerHour As Long = 36005
+        Dim secondsPerHour As Long = 3600
         Dim secondsPerMinute As Long = 60
         Dim listTimeOut As New Generic.List(Of Integer)
 
@@ -609,7 +609,7 @@ Partial Public Class fenlaLio
                 startTime = item.Value
                 duration = Now.Subtract(startTime)
                 secondLength = duration.Days * secondsPerDay + duration.Hours * secondsPerHour + duration.Minutes * secondsPerMinute + duration.Seconds
-                If secondLength > 180 Then listTimeOut.Add(intCnnID)
+                If secondLength > intcstMaxConnectionTime Then listTimeOut.Add(intCnnID)
             Next
 
             'If there is the time out connection, stop the connections

@@ -24,7 +24,7 @@ Partial Public Class fenlaLio
     Private Shared ID_LoginCount_dict As New Dictionary(Of Integer, Integer)
     Private Shared ID_Verification_dict As New Dictionary(Of Integer, Boolean)
     Private Shared ID_ConnetionStartTime_dict As New Dictionary(Of Integer, DateTime)
-    Private Shared intMaxLoginNum As Integer = 3
+    Private Shared intMaxLoginNum As Integer = intcstDefaultMaxUserLogin
 
     ''' <summary>
     ''' This field initializer runs when the form is constructed. Parse throws if strcstIP is not a

@@ -65,7 +65,7 @@ Partial Public Class fenlaLio
                 Select Case intBellDeviceType
                     Case 1 'For relay device
                         If blnRelayIsConnected Then
-                            intNewTrafficLightIndex = 3 'bell device operational: green light
+                            intNewTrafficLightIndex = gcintGreen 'bell device operational: green light
                             btnRingOrStopBell.Enabled = True
                             strRelayConnectionStatusMessage = "USB relay is connnected."
                             ' The alarm warning is cleared only when the alarm uses the same
@@ -74,7 +74,7 @@ Partial Public Class fenlaLio
                                 lblAlarmWarning.Text = ""
                             End If
                         Else
-                            intNewTrafficLightIndex = 1 'bell device non-operational: red light
+                            intNewTrafficLightIndex = gcintRed 'bell device non-operational: red light
                             btnRingOrStopBell.Enabled = False
                             strRelayConnectionStatusMessage = "* USB relay is Not connnected."
                             strDeviceStatusLogMessage = "The iBell Controller Plus is Not operational."
@@ -84,14 +84,14 @@ Partial Public Class fenlaLio
                         ' The audio file is checked again here. blnRingtonAudioIsAccessible only
                         ' triggers this section when it changes.
                         If CheckRingtonAudioFile() Then
-                            intNewTrafficLightIndex = 3
+                            intNewTrafficLightIndex = gcintGreen
                             btnRingOrStopBell.Enabled = True
                             strSpeakerConnectionStatusMessage = "Audio bell Is operational."
                             If intAlarmDeviceType = 2 Then
                                 lblAlarmWarning.Text = ""
                             End If
                         Else
-                            intNewTrafficLightIndex = 1
+                            intNewTrafficLightIndex = gcintRed
                             btnRingOrStopBell.Enabled = False
                             strSpeakerConnectionStatusMessage = "* Audio Bell Is Not operational."
                             strDeviceStatusLogMessage = "* Warning: Controller Plus is Not operational."
@@ -102,7 +102,7 @@ Partial Public Class fenlaLio
                         'Check scenarios in the following order.
 
                         If blnRelayIsConnected And CheckRingtonAudioFile() Then
-                            intNewTrafficLightIndex = 3
+                            intNewTrafficLightIndex = gcintGreen
                             btnRingOrStopBell.Enabled = True
                             strRelayConnectionStatusMessage = "Both electrical bell And audio bell are operational."
                             If intAlarmDeviceType = 3 Then
@@ -110,7 +110,7 @@ Partial Public Class fenlaLio
                             End If
 
                         ElseIf Not blnRelayIsConnected And Not CheckRingtonAudioFile() Then
-                            intNewTrafficLightIndex = 1 'Bell device non-operational: red light
+                            intNewTrafficLightIndex = gcintRed 'Bell device non-operational: red light
                             btnRingOrStopBell.Enabled = False
                             strRelayConnectionStatusMessage = "* USB relay is Not connnected."
                             strSpeakerConnectionStatusMessage = "* Audio bell is Not operational."
@@ -118,14 +118,14 @@ Partial Public Class fenlaLio
 
                         ElseIf blnRelayIsConnected And Not CheckRingtonAudioFile() Then
                             ' One bell still works, so ringing stays enabled.
-                            intNewTrafficLightIndex = 2 ' Bell device partially operational: Yellow light
+                            intNewTrafficLightIndex = gcintYellow ' Bell device partially operational: Yellow light
                             btnRingOrStopBell.Enabled = True
                             strRelayConnectionStatusMessage = "USB relay is connnected. Controller Plus is partially operational."
                             strSpeakerConnectionStatusMessage = "* Warning: Audio bell is Not operational."
                             strDeviceStatusLogMessage = strSpeakerConnectionStatusMessage
 
                         ElseIf Not blnRelayIsConnected And CheckRingtonAudioFile() Then
-                            intNewTrafficLightIndex = 2
+                            intNewTrafficLightIndex = gcintYellow
                             btnRingOrStopBell.Enabled = True
                             strRelayConnectionStatusMessage = "Audio bell is operational. Controller Plus is partially operational."
                             strSpeakerConnectionStatusMessage = "* Warning: USB Relay is Not connected. Electrical bell is Not operational."
@@ -169,14 +169,14 @@ Partial Public Class fenlaLio
                 If blnDatabaseIsAccessible Then
                     strDatabaseStatusMessage = "Database is accessible."
                     ' The light lowered for the database goes back up when the bell devices work.
-                    If intNewTrafficLightIndex = 2 And (intBellDeviceType <> 3 Or (blnRelayIsConnected And CheckRingtonAudioFile())) Then
-                        intNewTrafficLightIndex = 3
+                    If intNewTrafficLightIndex = gcintYellow And (intBellDeviceType <> 3 Or (blnRelayIsConnected And CheckRingtonAudioFile())) Then
+                        intNewTrafficLightIndex = gcintGreen
                     End If
 
                 Else
                     'For database conectivity problem, the bell device is partially operational: yellow light
-                    If intNewTrafficLightIndex = 3 Then
-                        intNewTrafficLightIndex = 2
+                    If intNewTrafficLightIndex = gcintGreen Then
+                        intNewTrafficLightIndex = gcintYellow
                     End If
                     strDatabaseStatusMessage = "* Warning: Database is Not accessible."
                     strDatabaseStatusLogMessage = strDatabaseStatusMessage
@@ -204,11 +204,11 @@ Partial Public Class fenlaLio
                 ' Reached only with 1, 2 or 3, because the index starts at -1 and is only ever set
                 ' to those values.
                 Select Case intNewTrafficLightIndex
-                    Case 3 'bell device operational: green light
+                    Case gcintGreen 'bell device operational: green light
                         strNewTrafficLightFileName = "Green_Light_vtl.bmp"
-                    Case 2 'bell device partially operational: yellow light
+                    Case gcintYellow 'bell device partially operational: yellow light
                         strNewTrafficLightFileName = "Yellow_Light_vtl.bmp"
-                    Case 1 'bell device non-operational: red light
+                    Case gcintRed 'bell device non-operational: red light
                         strNewTrafficLightFileName = "Red_Light_vtl.bmp"
                 End Select
                 ChangeTrafficLightImage(strNewTrafficLightFileName)
@@ -239,26 +239,26 @@ Partial Public Class fenlaLio
                 If intAlarmDeviceType = 2 Then
                     ' A code outside 0 to 4 leaves the label blank and shows no message.
                     Select Case (intAlarmAudioCode)
-                        Case 0 'Audio alarm is OK
+                        Case gintAudioReady 'Audio alarm is OK
                             strAlarmMessage = "Audio alarm is operational"
 
-                        Case 1 'Audio alarm file is missing/corrupted
+                        Case gintNoAudioFolder 'Audio alarm file is missing/corrupted
                             strAlarmMessage = "* Warning: Audio alarm is Not operational."
                             strAlarmLogMessage = strAlarmMessage
                             lblAlarmWarning.Text = "Audio Alarm Fault"
 
-                        Case 2 'Fire audio alarm file is missing/corrupted
+                        Case gintNoFireAlarmAudio 'Fire audio alarm file is missing/corrupted
                             strAlarmMessage = "* Warning: Fire audio alarm is Not operational."
                             strAlarmLogMessage = strAlarmMessage
                             lblAlarmWarning.Text = "Fire Audio Alarm Fault"
 
-                        Case 3 'Lockdown audio alarm is missing/corrupted
+                        Case gintNoLockdownAudio 'Lockdown audio alarm is missing/corrupted
                             strAlarmMessage = "* Warning: Lockdown audio alarm is Not operational."
                             strAlarmLogMessage = strAlarmMessage
                             lblAlarmWarning.Text = "Lockdown Audio Alarm Fault"
 
 
-                        Case 4 'Fire audio alarm is missing and/or lockdown audio alarm are missing/corrupted
+                        Case gintNoFireAndLockdownAudio 'Fire audio alarm is missing and/or lockdown audio alarm are missing/corrupted
                             strAlarmMessage = "* Warning: Fire and Lockdown audio alarms are Not operational."
                             strAlarmLogMessage = strAlarmMessage
                             lblAlarmWarning.Text = "Audio Alarm Fault"
@@ -266,25 +266,25 @@ Partial Public Class fenlaLio
                 End If
 
                 If intAlarmDeviceType = 3 Then 'For both electrical bell and audio 
-                    If intAlarmAudioCode = 0 And blnRelayIsConnected Then
+                    If intAlarmAudioCode = gintAudioReady And blnRelayIsConnected Then
                         strAlarmMessage = "Alarm is operational"
                         ' Type 3 also traces the success message, while types 1 and 2 trace
                         ' warnings only.
                         objLog.TraceLog(strAlarmMessage, "Alarm Log")
 
-                    ElseIf intAlarmAudioCode <> 0 And blnRelayIsConnected Then
+                    ElseIf intAlarmAudioCode <> gintAudioReady And blnRelayIsConnected Then
 
                         strAlarmMessage = "Warning: Audio alarm is Not operational"
                         strAlarmLogMessage = strAlarmMessage
                         lblAlarmWarning.Text = "Audio Alarm Fault"
 
-                    ElseIf intAlarmAudioCode = 0 And Not blnRelayIsConnected Then
+                    ElseIf intAlarmAudioCode = gintAudioReady And Not blnRelayIsConnected Then
 
                         strAlarmMessage = "Warning: Bell alarm is Not operational"
                         strAlarmLogMessage = strAlarmMessage
                         lblAlarmWarning.Text = "Bell Alarm Fault"
 
-                    ElseIf intAlarmAudioCode <> 0 And Not blnRelayIsConnected Then
+                    ElseIf intAlarmAudioCode <> gintAudioReady And Not blnRelayIsConnected Then
 
                         strAlarmMessage = "Warning: Alarm is Not operational"
                         strAlarmLogMessage = strAlarmMessage
@@ -404,9 +404,9 @@ Partial Public Class fenlaLio
             RelayCheckingTimer.Stop()
             If CheckRelayConnection() Then
                 ' 50000 ms (50 s) between checks while connected, 10000 ms (10 s) while not.
-                RelayCheckingTimer.Interval = 50000
+                RelayCheckingTimer.Interval = gcintAfterRelayPluginChecking
             Else
-                RelayCheckingTimer.Interval = 10000
+                RelayCheckingTimer.Interval = gcintBeforeRelayPluginChecking
                 'Send reminders to show connection status only if the device is in relay mode
                 If intBellDeviceType <> 2 Then
                     ShowStatusInBalloontip(True, "USB Relay is not connected. Electrical bell is not operational")
@@ -538,18 +538,16 @@ Partial Public Class fenlaLio
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
 
         Dim objCopyData As CopyData
-        Dim intLMSG_CopyData As Integer
 
         Try
 
 
-            ' &H4A is WM_COPYDATA. Only the cbData field of the sender's data is read, and it is
-            ' used as the update request code. WM_COPYDATA and WM_DEVICECHANGE are handled here
-            ' and never passed on to MyBase.WndProc.
-            If m.Msg = &H4A Then
+            ' Only the cbData field of the sender's data is read, and it is used as the update
+            ' request code. WM_COPYDATA and WM_DEVICECHANGE are handled here and never passed on to
+            ' MyBase.WndProc.
+            If m.Msg = WM_COPYDATA Then
                 objCopyData = m.GetLParam(GetType(CopyData))
-                intLMSG_CopyData = objCopyData.cbData
-                ProcessRequestForUpdate(intLMSG_CopyData)
+                ProcessRequestForUpdate(objCopyData.cbData)
 
             ElseIf m.Msg = WM_DEVICECHANGE Then
                 ' WParam contains the change type
