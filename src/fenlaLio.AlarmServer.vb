@@ -16,27 +16,6 @@ Partial Public Class fenlaLio
     '       Ver 1.00.005 Aug 2014 - a server class added to handcle all server functionalities
     ' -----------------------------------------------------------------------------------------------
 
-#Region "Data structure, constants and objects"
-    'variables and components for screen display and log
-
-    ' Server constant and data
-    'indicator of the start of a server
-    'a default port is being adopted although port number can be
-    'in a range of 10000 to 60000 to avoid common port clash
-
-    'constants defined for client-server communication
-    'the following two lines of code are mandatory for server socket connection.
-    'information strings sent to client
-    ' login info and authentication is handled in codes from module: iBell_Plus_Login.vb
-
-
-    ' 2. server objects and variables
-
-    ' controls
-
-#End Region
-
-
 #Region "Bell and audio alarm data"
 
     Private Function LoadAlarmDataByDeviceTypeAndSetNameList(Optional blnReloadAlarmNameList As Boolean = False) As Boolean

@@ -10,9 +10,6 @@ Imports System.Data.SqlClient
 Partial Public Class fenlaLio
     Inherits System.Windows.Forms.Form
 
-    'Drill Schedule variables
-
-
     ''' <summary>
     ''' Runs the named alarm on bell, audio or both, as set by intAlarmDeviceType. The list-box
     ''' names are mapped only while blnAlarmIsRunning is set, so callers must set that flag

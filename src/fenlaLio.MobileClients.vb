@@ -5,30 +5,6 @@ Imports System.IO.Ports
 Partial Public Class fenlaLio
     Inherits System.Windows.Forms.Form
 
-#Region "Variable & Constant Declarations"
-
-#Region "Constants for Authorising the connected mobile alarm"
-    'the message to the connection which has entered too many wrong passwords.
-    'the message to indicate the connected user does not have the permission to run alarm.
-    'the message prefix of every reply
-#End Region
-
-
-#Region "Constants for bell system & iBell Plus Lib"
-    'The message if the username or password of the new connection is empty
-    'The message when an unauthorised user wants to run alarm via the server
-    'The message when connection becomes time out
-    'The message to the connection which has entered too many wrong passwords.
-#End Region
-
-#End Region
-
-#Region "Variable Declarations"
-#End Region
-
-#Region "Controls"
-#End Region
-
 #Region "Customised Class DataStore to store client socket and message"
     Private Class DataStore
         Private Shared intConnectionID As Integer
@@ -65,28 +41,6 @@ Partial Public Class fenlaLio
         End Property
 
     End Class
-#End Region
-
-#Region "Customised DataStore to store ID, socket and message"
-
-#End Region
-
-#Region "Global Variables Declaration"
-
-#Region "for recording running status"
-
-#End Region
-
-#Region "For logging files"
-
-#End Region
-
-#Region "for network"
-
-
-
-#End Region
-
 #End Region
 
 #Region "Network Processing"

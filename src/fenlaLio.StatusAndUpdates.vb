@@ -6,13 +6,6 @@ Imports iBell_Lib
 Partial Public Class fenlaLio
     Inherits System.Windows.Forms.Form
 
-    'Core modules
-
-    'Class level variables for multiple service procedures
-
-
-    'Cross event variables
-
     Private Sub DisplayAndLogStatus()
         'This sub display and log current device status accordingly based on the bell device and its hardware connection
         'The "Play"/"Stop" bell button is also enabled/disabled based on device status.

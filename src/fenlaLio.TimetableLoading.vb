@@ -13,11 +13,6 @@ Imports iBell_Plus_Lib
 Partial Public Class fenlaLio
     Inherits System.Windows.Forms.Form
 
-#Region "Private Variables and Constants Declarations:"
-
-#End Region
-
-
 #Region "Form and Control Events and Timers:"
 
     ''' <summary>
