@@ -37,17 +37,13 @@ Public Class AlarmDrillInfo
         Get
 
             ' Initial values
-            Dim IsDateExist As Boolean = False
             Dim objDrillNameTimePair As New DrillTypeNameTime
-            Dim intMinute As Integer = Today.Minute
 
             ' Increment the index
             intIndex += 1
 
             ' validate the index value
             If (intIndex < intNameTimePairNum) Then
-                IsDateExist = True
-
                 ' Get the Name and Time
                 objDrillNameTimePair = If(intIndex = 0, ltDrillData.GetFirst(), ltDrillData.GetNext())
             Else

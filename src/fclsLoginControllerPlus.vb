@@ -133,7 +133,6 @@ Public Class fclsLoginControllerPlus
     End Sub
 
     Private Sub VerifyUser()
-        Dim blnNeedSignIn As Boolean = False
         Static intAdminCounter As Integer = 0
         Static intLoginCounter As Integer = 0
 

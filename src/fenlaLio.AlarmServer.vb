@@ -43,8 +43,6 @@ Partial Public Class fenlaLio
 
                 blnDatabaseIsAccessible = True
 
-                Dim blnIsAllAlarms As Boolean = False
-
                 Select Case intAlarmDeviceType
                     Case 1
                         blnIsBellAlarm = True
@@ -63,7 +61,6 @@ Partial Public Class fenlaLio
                         ltBellAlarmNamePattern = New List(Of BellAlarmNamePattern)
                         ltAlarmAudioSettings = New List(Of AlarmAudioSettings)
                         lblSelectOtherAlarm.Text = "Click to select other alarm below:"
-                        blnIsAllAlarms = True
                 End Select
 
                 blnFireAlarmIsSetup = False
@@ -76,7 +73,6 @@ Partial Public Class fenlaLio
                 objOLEDataReader = objOLECommand.ExecuteReader()
 
                 If objOLEDataReader.HasRows And objOLEDataReader.FieldCount > 0 Then
-                    Dim blnIsNextDeviceTypeOfAudio = False
                     Dim strAlarmName As String = ""
                     Dim strAlarmPattern As String = ""
                     Dim blnBellAlarmValue As Boolean = True

@@ -200,8 +200,7 @@ Partial Public Class fenlaLio
         Try
             Dim strRingtonName As String = str_iBellRoot & "\Audio Files\BellRingtone"
 
-            Dim strBellRingtoneName As Object
-            strBellRingtoneName = strRingtonName & ".mp3"
+            Dim strBellRingtoneName As String = strRingtonName & ".mp3"
 
             If Not File.Exists(strBellRingtoneName) Then
                 strBellRingtoneName = strRingtonName & ".wav"
@@ -474,7 +473,7 @@ Partial Public Class fenlaLio
 
         ' The static holds the last database state seen and starts True, so an inaccessible
         ' database on the first call counts as a change.
-        Static blnFirstTime As Boolean = True
+        Static blnPreviousDatabaseStatus As Boolean = True
 
         Try
             iBellControllerIcon.Visible = True
@@ -495,9 +494,9 @@ Partial Public Class fenlaLio
                 End If
             End If
 
-            If blnFirstTime <> blnDatabaseIsAccessible Then
+            If blnPreviousDatabaseStatus <> blnDatabaseIsAccessible Then
                 blnStatusChanged = True
-                blnFirstTime = blnDatabaseIsAccessible
+                blnPreviousDatabaseStatus = blnDatabaseIsAccessible
             End If
 
             Static blnFirstDisplay As Boolean = True

@@ -88,18 +88,18 @@ Partial Public Class fenlaLio
                         BellSchedulingTimer.Stop()
                         BellSchedulingTimer.Dispose()
                         Dim strName As String = objAlarmBellSettings.Name
-                        Dim st As String = ""
+                        Dim strFinishedMessage As String = ""
                         ' Names are compared case-insensitively here, so "ALL CLEAR" ends the
                         ' sequence the same way as "All Clear".
                         If strName.ToLower = "All Clear".ToLower Then
-                            st = "All Clear finished."
+                            strFinishedMessage = "All Clear finished."
                         ElseIf strName.ToLower = "All Clear (no signal)".ToLower Then
-                            st = "The alarm drill finished."
+                            strFinishedMessage = "The alarm drill finished."
                         Else
-                            st = strName & " drill alarm finished."
+                            strFinishedMessage = strName & " drill alarm finished."
                         End If
 
-                        logControllerMessageAndAddToStatusBox(st)
+                        logControllerMessageAndAddToStatusBox(strFinishedMessage)
                         ' Log and print the next drill time in the status text box.
                         If objDayDrillSettings.CurrentIndex >= 0 AndAlso blnDrillIsRunning Then
                             Dim strDrillName As String = objDayDrillSettings.CurrentDrill.Name

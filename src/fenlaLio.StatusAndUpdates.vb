@@ -443,7 +443,6 @@ Partial Public Class fenlaLio
             'Check audio bell audio file status
             If intNewBellDeviceType <> intBellDeviceType Then
                 intBellDeviceType = intNewBellDeviceType
-                Dim strBellDeviceUpdateMessage As String = ""
 
                 Select Case intBellDeviceType
 
@@ -487,7 +486,6 @@ Partial Public Class fenlaLio
                 ConfigureAlarmAndDrill()
                 'Reload entire alarm list if the device type code is changed because the namelist is organized differently for difference device type
                 LoadAlarmDataByDeviceTypeAndSetNameList(True)
-                Dim strAlarmDeviceUpdateMessage As String = ""
 
                 Select Case intAlarmDeviceType
 
@@ -678,9 +676,8 @@ Partial Public Class fenlaLio
             End If
 
             'Set the load on time
-            Dim dtOneMillisecondBeforeMidnightTimeOfOperationDay As Date = CDate(CStr(dtDayAfterLoading) & strMidnightAutoLoadingTime)
-            Dim dtTimeNow As Date = Now
-            Dim objTimeSpan As TimeSpan = dtOneMillisecondBeforeMidnightTimeOfOperationDay.Subtract(Now)
+            Dim dtMidnightOperationTime As Date = CDate(CStr(dtDayAfterLoading) & strMidnightAutoLoadingTime)
+            Dim objTimeSpan As TimeSpan = dtMidnightOperationTime.Subtract(Now)
             Dim lngTimeDiff As Long = 0
             ' Whole seconds to the target, rounded up when a fraction remains. For example, 1 day
             ' 2 h 3 min 4.5 s gives 86400 + 7200 + 180 + 4 + 1 = 93785 s. A target in the past
