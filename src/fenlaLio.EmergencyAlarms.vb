@@ -846,7 +846,7 @@ Partial Public Class fenlaLio
 
 
         Catch ex As Exception
-            logControllerMessageAndAddToStatusBox("* LockdownAlarmRunByMobileOrDrill() Exception: " & ex.Message)
+            logControllerMessageAndAddToStatusBox("* LockdownAlarmRunByMoblieOrDrill() Exception: " & ex.Message)
 
         End Try
 
